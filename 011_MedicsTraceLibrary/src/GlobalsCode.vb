@@ -9,4 +9,8 @@ Module GlobalsCode
     ''' Separates the fields in both info classes; values must not contain it.
     ''' </summary>
     Public Const INNER_DELIMITER As String = "ë"
+    ''' <summary>Retrace counts passed to TraceInfoClass.Parse.</summary>
+    Public Enum TraceIndex
+        MessageHeader = 0
+    End Enum
 End Module

@@ -73,10 +73,9 @@ Public Class TraceSourceClass
               ByVal TraceEventType_IN As TraceEventType, _
               ByVal SourceIDinteger_IN As Integer, _
               ByVal MessageTextString_IN As String)
-        ' Compares the event type with the level numerically: at Warning (7), Critical (1), Error
-        ' (2) and Warning (4) pass, Information (8) does not. Filtered events never build a
-        ' packet.
-        If TraceEventType_IN <= InternalTraceSourceM.Switch.Level Then
+        ' The switch decides whether the event type is within its level: at Warning, Critical,
+        ' Error and Warning pass, Information does not. Filtered events never build a packet.
+        If InternalTraceSourceM.Switch.ShouldTrace(TraceEventType_IN) Then
             With New TraceMessageClass(ApplicationInfoPM, MessageTextString_IN)
                 InternalTraceSourceM.TraceEvent( _
                     TraceEventType_IN, _

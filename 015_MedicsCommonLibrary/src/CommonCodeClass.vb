@@ -813,7 +813,7 @@ Public Class CommonCodeClass
 
         Dim chrLowLimit As Char = Chr(32)             'Space
         Dim chrHighLimit As Char = Chr(126)           'Tilde
-        Dim strDisplay As New Text.StringBuilder
+        Dim strDisplay As New System.Text.StringBuilder
         Dim chrUnknown As Char
 
         For Each chrUnknown In UnprintableString_IN.ToCharArray()
