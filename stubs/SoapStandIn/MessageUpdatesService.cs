@@ -1,6 +1,5 @@
 // Stand-in for the MessageUpdates SOAP service that 006 GARVOVANMessages calls: messages kept per client code in
-// memory while the stand-in runs, each unread until ReadMessagebyId. Every request's Authentication must equal
-// environment variable MESSAGEUPDATES_AUTH (default "demo-key").
+// memory while the stand-in runs, each unread until ReadMessagebyId. Every request's Authentication must be "secret".
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -11,7 +10,7 @@ namespace SoapStandIn
     public class MessageUpdatesService : ISoapService
     {
         static readonly XNamespace Ns = "http://tempuri.org/";
-        readonly string auth = Environment.GetEnvironmentVariable("MESSAGEUPDATES_AUTH") ?? "demo-key";
+        const string Key = "secret";
         readonly List<Message> messages = new List<Message>();
 
         class Message
@@ -26,7 +25,7 @@ namespace SoapStandIn
         {
             XElement arg = request.Elements().First();
             string Field(string name) => (string)arg.Element(Ns + name) ?? "";
-            if (Field("Authentication") != auth)
+            if (Field("Authentication") != Key)
                 throw new UnauthorizedAccessException("Authentication failed.");
             string client = Field("ClientCode");
             lock (messages)
