@@ -201,7 +201,7 @@ namespace ImageToPdf
                             MemoryStream ms = new MemoryStream();
                             b2.Save(ms, imgfmt);
                             Image img2 = Image.FromStream(ms);
-                            iTextSharp.text.Image i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                            iTextSharp.text.Image i = GetInstance(img2, imgfmt);
                             // Pages here are always A4 portrait, so only the RotateToFit half of
                             // this test can be true. With RotateToFit off, a landscape frame takes
                             // the unrotated branch below.
@@ -215,7 +215,7 @@ namespace ImageToPdf
                                         // rebuilt from the rotated bitmap rather than reusing the
                                         // instance made above.
                                         img2.RotateFlip(RotateFlipType.Rotate90FlipNone);
-                                        i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                                        i = GetInstance(img2, imgfmt);
                                         // An absolute position at the page corner ignores the 25.4
                                         // point margins given to the document.
                                         i.SetAbsolutePosition(0, 0);
@@ -226,7 +226,7 @@ namespace ImageToPdf
                                     else
                                     {
                                         img2.RotateFlip(RotateFlipType.Rotate270FlipNone);
-                                        i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                                        i = GetInstance(img2, imgfmt);
                                         i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
                                         i.SetAbsolutePosition(0, 0);
                                     }
@@ -318,8 +318,7 @@ namespace ImageToPdf
                     {
                         i.RotationDegrees = 270;
                         i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
-                        // With 270 degrees, the image is anchored at the right edge of the page.
-                        i.SetAbsolutePosition(document.PageSize.Width, 0);
+                        i.SetAbsolutePosition(0, 0);
                     }
                 }
                 catch (Exception ex)
@@ -378,7 +377,7 @@ namespace ImageToPdf
                     MemoryStream ms = new MemoryStream();
                     b2.Save(ms, imgfmt);
                     Image img2 = Image.FromStream(ms);
-                    iTextSharp.text.Image i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                    iTextSharp.text.Image i = GetInstance(img2, imgfmt);
                     // Unlike the split path, any landscape frame is turned, 90 degrees with
                     // RotateToFit and 270 without.
                     if (img2.Width > img2.Height)
@@ -388,14 +387,14 @@ namespace ImageToPdf
                             if (RotateToFit)
                             {
                                 img2.RotateFlip(RotateFlipType.Rotate90FlipNone);
-                                i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                                i = GetInstance(img2, imgfmt);
                                 i.SetAbsolutePosition(0, 0);
                                 i.ScaleToFit(document.PageSize.Height, document.PageSize.Width);
                             }
                             else
                             {
                                 img2.RotateFlip(RotateFlipType.Rotate270FlipNone);
-                                i = iTextSharp.text.Image.GetInstance(img2, imgfmt);
+                                i = GetInstance(img2, imgfmt);
                                 i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
                                 i.SetAbsolutePosition(0, 0);
                             }
@@ -439,6 +438,16 @@ namespace ImageToPdf
         #endregion
 
         #region Helpers
+        /// <summary>
+        /// Encodes the image in the given format and makes the iTextSharp image from those bytes.
+        /// </summary>
+        private static iTextSharp.text.Image GetInstance(Image image, ImageFormat format)
+        {
+            MemoryStream ms = new MemoryStream();
+            image.Save(ms, format);
+            return iTextSharp.text.Image.GetInstance(ms.ToArray());
+        }
+
         public ImageFormat GetImageFormat(string filename)
         {
             ImageFormat frmt;
@@ -473,7 +482,9 @@ namespace ImageToPdf
                     break;
                 case ".tif":
                 case ".tiff":
-                    frmt = ImageFormat.Tiff;
+                    // TIFF frames are re-encoded as PNG: libgdiplus (Mono) fails on re-encoding a
+                    // decoded TIFF frame as TIFF.
+                    frmt = ImageFormat.Png;
                     break;
                 default:
                     frmt = ImageFormat.Bmp;
