@@ -338,14 +338,6 @@ namespace QUATEZO.NET.EMDEON
                         {
                             // do nothing. file didnt exist. if it did we dont care. 
                         }
-                        try
-                        {
-                            System.IO.File.Delete(options.outputLogFilePath);
-                        }
-                        catch (System.Exception)
-                        {
-                            // do nothing. file didnt exist. if it did we dont care. 
-                        }
 
                                 String outputFileName = options.outputFilePath;
                         if (outputFileName == "")
