@@ -19,7 +19,11 @@ namespace GARVOVANMessages.GARVOVANMessagesWebReference
     {
         public MessageUpdates()
         {
-            this.Url = System.Configuration.ConfigurationManager.AppSettings["GARVOVANMessages.MessageUpdates"];
+            string urlSetting = System.Configuration.ConfigurationManager.AppSettings["GARVOVANMessages.MessageUpdates"];
+            if ((urlSetting != null))
+            {
+                this.Url = urlSetting;
+            }
         }
 
         [SoapDocumentMethod("http://tempuri.org/GetLatestMessage", RequestNamespace = "http://tempuri.org/", ResponseNamespace = "http://tempuri.org/", Use = System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle = SoapParameterStyle.Wrapped)]
