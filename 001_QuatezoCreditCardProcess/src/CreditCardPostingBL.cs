@@ -139,6 +139,7 @@ namespace Quatezo.CreditCardProcess
 			if (entity != 0)
 			{
 				this.EliteDatabase.Entity = entity;
+				this.Entity = entity;
 			}
 			if (!String.IsNullOrEmpty(appuser))
 			{
@@ -384,7 +385,7 @@ namespace Quatezo.CreditCardProcess
 				// Database work happens only when the gateway approved the sale and the mode is
 				// Production. In every other case the status from the base call is returned
 				// unchanged.
-				if (status == ProcessStatus.Success && this.TransMode == ProcessMode.Production)
+				if (status == ProcessStatus.Authorized && this.TransMode == ProcessMode.Production)
 				{
 					switch (this.PostingMethod)
 					{
@@ -454,7 +455,7 @@ namespace Quatezo.CreditCardProcess
 				// Exceptions from the void call itself are caught inside. Exceptions raised while
 				// creating the application are caught only if they are DllNotFoundException or
 				// EntryPointNotFoundException; any other kind reaches the caller.
-				if (status == ProcessStatus.Success && this.TransMode == ProcessMode.Production)
+				if (status == ProcessStatus.Authorized && this.TransMode == ProcessMode.Production)
 				{
 					ICreditCard dApp = null;
 					
@@ -513,7 +514,7 @@ namespace Quatezo.CreditCardProcess
 
 			try
 			{
-				if (status == ProcessStatus.Success && this.TransMode == ProcessMode.Production)
+				if (status == ProcessStatus.Authorized && this.TransMode == ProcessMode.Production)
 				{
 					ICreditCard dApp = null;
 					

@@ -1,0 +1,8 @@
+// Namespaces the files import and use nothing of.
+namespace MedicsAppDataProv
+{
+}
+
+namespace Quatezo.DataProvider
+{
+}
