@@ -1,0 +1,69 @@
+// Test helper for the parts that call SOAP services: starts the SOAP stand-in (stubs/SoapStandIn) on 127.0.0.1:18041
+// for the tests of one collection, and runs a program's Main in this process (in an AppDomain of its own) with the stand-in registry.
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using Xunit;
+
+namespace CSharpTests
+{
+    public sealed class SoapStandInFixture : IDisposable
+    {
+        public const int Port = 18041;
+        readonly Process standIn;
+
+        public SoapStandInFixture()
+        {
+            string dir = AppDomain.CurrentDomain.BaseDirectory;
+            standIn = Process.Start(new ProcessStartInfo("mono", "SoapStandIn.exe " + Port + " 600")
+            {
+                WorkingDirectory = dir,
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+            });
+            if (standIn.StandardOutput.ReadLine() == null)
+                throw new InvalidOperationException("The SOAP stand-in did not start (port " + Port + " in use?)");
+            string root = dir;
+            while (!Directory.Exists(Path.Combine(root, "stubs", "registry")))
+                root = Path.GetDirectoryName(root);
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(root, "stubs", "registry"));
+        }
+
+        /// <summary>
+        /// Runs the named program (beside the tests) as it runs alone: in its own AppDomain with its own .exe.config,
+        /// on an STA thread, for a minute at most.
+        /// </summary>
+        public static void RunMain(string program, params string[] args)
+        {
+            string dir = AppDomain.CurrentDomain.BaseDirectory;
+            AppDomain domain = AppDomain.CreateDomain(program, null, new AppDomainSetup
+            {
+                ApplicationBase = dir,
+                ConfigurationFile = Path.Combine(dir, program + ".exe.config"),
+            });
+            Exception error = null;
+            var thread = new Thread(() =>
+            {
+                try { domain.ExecuteAssembly(Path.Combine(dir, program + ".exe"), args); }
+                catch (Exception ex) { error = ex; }
+            }) { IsBackground = true };
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.Start();
+            Assert.True(thread.Join(60000), program + " did not end (a message box?)");
+            Assert.Null(error);
+            AppDomain.Unload(domain);
+        }
+
+        public void Dispose()
+        {
+            standIn.Kill();
+            standIn.Dispose();
+        }
+    }
+
+    [CollectionDefinition("SoapStandIn")]
+    public class SoapStandInCollection : ICollectionFixture<SoapStandInFixture>
+    {
+    }
+}
