@@ -41,9 +41,12 @@ namespace SoapStandIn
         internal static void Authenticate(XElement header)
         {
             XElement auth = header?.Element(Ns + "AuthSOAPHeader");
-            string user = (string)auth?.Element(Ns + "User") ?? "";
-            if (!Accounts.TryGetValue(user, out string password) || password != (string)auth.Element(Ns + "Password"))
+            if (!IsKnown((string)auth?.Element(Ns + "User"), (string)auth?.Element(Ns + "Password")))
                 throw new UnauthorizedAccessException("Unauthorized: unknown user name or wrong password");
         }
+
+        /// <summary>True for a user name and password of an account the stand-in knows (004's and 005's services).</summary>
+        internal static bool IsKnown(string user, string password) =>
+            user != null && Accounts.TryGetValue(user, out string known) && known == password;
     }
 }

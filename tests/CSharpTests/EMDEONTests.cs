@@ -8,7 +8,7 @@ namespace CSharpTests
     [Collection("SoapStandIn")]
     public class EMDEONTests
     {
-        const string Inquiry270 = "ISA*00*          *00*          *ZZ*PRACTICE       *ZZ*BVHP1          *161101*1200*^*00501*000000001*0*T*:~" +
+        internal const string Inquiry270 = "ISA*00*          *00*          *ZZ*PRACTICE       *ZZ*BVHP1          *161101*1200*^*00501*000000001*0*T*:~" +
             "GS*HS*PRACTICE*BVHP1*20161101*1200*1*X*005010X279A1~ST*270*0001*005010X279A1~BHT*0022*13*10001234*20161101*1200~" +
             "HL*1**20*1~NM1*PR*2*BLUE VALLEY HEALTH PLAN*****PI*BVHP1~HL*2*1*21*1~NM1*1P*2*GOOD HEALTH CLINIC*****XX*1234567893~" +
             "HL*3*2*22*0~NM1*IL*1*DOE*JANE****MI*123456789~DMG*D8*19700101~EQ*30~SE*11*0001~GE*1*1~IEA*1*000000001~";

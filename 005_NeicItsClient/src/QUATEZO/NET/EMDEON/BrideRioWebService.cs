@@ -6,8 +6,7 @@ using System.Runtime.InteropServices;
 using System.Security.Cryptography.X509Certificates;
 using System.Windows.Forms;
 using evleza.com.changehealthcare.its.cert;
-using QUATEZO.NET.EMDEON.Classes;
-using QUATEZO.NET.EMDEON.Classes.Status;
+using NeicItsClient;
 using CommandLine;
 using Microsoft.Win32;
 
@@ -268,13 +267,6 @@ namespace QUATEZO.NET.EMDEON
                             // exists after this run it came from this run. File.Delete does not
                             // throw when the file is absent.
                             File.Delete(logfilename);
-                        }
-                        catch (Exception ex)
-                        {
-                        }
-                        try
-                        {
-                            File.Delete(pa.outputLogFilePath);
                         }
                         catch (Exception ex)
                         {
