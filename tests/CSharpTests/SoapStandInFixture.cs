@@ -16,7 +16,7 @@ namespace CSharpTests
         public SoapStandInFixture()
         {
             string dir = AppDomain.CurrentDomain.BaseDirectory;
-            standIn = Process.Start(new ProcessStartInfo("mono", "SoapStandIn.exe " + Port + " 600")
+            standIn = Process.Start(new ProcessStartInfo("mono", "SoapStandIn.exe " + Port + " 300")
             {
                 WorkingDirectory = dir,
                 UseShellExecute = false,
