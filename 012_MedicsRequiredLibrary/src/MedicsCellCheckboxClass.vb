@@ -1,5 +1,5 @@
 Imports MedicsCommonLibrary.CommonCodeClass
-Imports RequiredGridControl
+Imports MedicsRequiredLibrary.RequiredGridControl
 
 Public Class MedicsCellCheckboxClass
     Inherits MedicsCellbaseclass

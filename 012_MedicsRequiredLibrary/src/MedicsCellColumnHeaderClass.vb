@@ -1,4 +1,4 @@
-Imports RequiredGridControl
+Imports MedicsRequiredLibrary.RequiredGridControl
 
 Public Class MedicsCellColumnHeaderClass
     Inherits MedicsCellbaseclass

@@ -1,4 +1,4 @@
-Imports RequiredGridControl
+Imports MedicsRequiredLibrary.RequiredGridControl
 
 Public Class MedicsCellHotspotClass
     Inherits MedicsCellbaseclass

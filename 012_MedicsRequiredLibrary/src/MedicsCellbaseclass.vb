@@ -1,4 +1,4 @@
-Imports RequiredGridControl
+Imports MedicsRequiredLibrary.RequiredGridControl
 
 ''' <summary>
 ''' Base for all grid cell kinds. It holds text and formatting plus a flag that each formatting

@@ -13,7 +13,7 @@ Imports MedicsCommonLibrary, MedicsCommonLibrary.CommonCodeClass
         TracingStart()
         ' Capture the starting colour before any required colouring replaces it; this is the
         ' colour restored once the field is filled.
-        NormalBackcolorM = Me.BackColor
+        NormalBackcolorM = MyBase.BackColor
         Me.RequiredEnabled = False
         Me.RequiredBackcolor = System.Drawing.Color.Aqua
         Me.RequiredDisplayName = Me.Name

@@ -61,12 +61,13 @@ Imports MedicsCommonLibrary.CommonProceduresCode
   End Class
 
   ''' <summary>
-  ''' Created first in the constructor, because RequiredEntered and CreateItemCollection read it.
+  ''' Created by whichever comes first, the constructor or the base class's CreateItemCollection
+  ''' call, because RequiredEntered and CreateItemCollection read it.
   ''' </summary>
   Private WithEvents ListboxItemsPM As ListboxItems
   Public Sub New()
     TracingStart()
-    ListboxItemsPM = New ListboxItems(Me)
+    If ListboxItemsPM Is Nothing Then ListboxItemsPM = New ListboxItems(Me)
     NormalBackcolorM = SystemColors.Window
     RequiredEnabledBooleanPM = False
     RequiredBackcolorPM = Color.Aqua
@@ -191,6 +192,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
   ''' </summary>
   Protected Overrides Function CreateItemCollection() As System.Windows.Forms.ListBox.ObjectCollection
     TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
+    If ListboxItemsPM Is Nothing Then ListboxItemsPM = New ListboxItems(Me)
     Return ListboxItemsPM
   End Function
 

@@ -15,6 +15,8 @@ Public Class CommonCodeClass
         None
         Start
         Full
+        Exact = Full
+        [Partial] = Start
     End Enum
 
     ''' <summary>
@@ -27,6 +29,7 @@ Public Class CommonCodeClass
         T_F
         True_False
         One_Zero
+        ZeroOneNA = One_Zero
     End Enum
 
 
