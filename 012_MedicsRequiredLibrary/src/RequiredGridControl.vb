@@ -1043,6 +1043,7 @@ Partial Public Class RequiredGridControl
                         CellDataString_string &= CellSpanGet(.SpanColumns)
                         'MP3 items
                         CellDataString_string &= CellFontGet(.Font)
+                        CellDataString_string &= CellTypeGet(MedicsCell_IN)
                         CellDataString_string &= ColorSetting.ColorToColorCode(.BackColor)
                         CellDataString_string &= ColorSetting.ColorToColorCode(.ForeColor)
                         CellDataString_string &= CellAlignmentGet(.Alignment)

@@ -182,11 +182,12 @@ Public Class RequiredLibraryTests
         Assert.Equal(GRID_DATA, Grid.GridDataString(vbCr, "|"))
 
         Grid.HeaderFormat = RequiredGridControl.MedicsHeaderFormatEnum.Header5
-        Grid.CellFormat = RequiredGridControl.MedicsCellFormatEnum.Control5
-        Dim Formatted As String = "|NameQ@125|OkQ@110" & vbCr & "|Ann00Q@0|104Q@0"
+        Grid.CellFormat = RequiredGridControl.MedicsCellFormatEnum.Control7
+        Dim Formatted As String = "|NameQ@125|OkQ@110" & vbCr & "|Ann2100Q@0|11C04Q@0"
         Grid.GridDataParse(Formatted, vbCr, "|", True)
         Assert.Equal(25, DirectCast(Grid.CellData(0, 1), MedicsCellColumnHeaderClass).FillWeight)
         Assert.True(DirectCast(Grid.CellData(1, 2), MedicsCellCheckboxClass).Checked)
+        Assert.Equal({2, 12}, {Grid.CellData(1, 1).SpanRows, Grid.CellData(1, 2).SpanColumns})
         Assert.Equal(Formatted, Grid.GridDataString(vbCr, "|"))
     End Sub
 
