@@ -158,27 +158,22 @@ End Class
 Public Class Grid
     Inherits Control
 
+    ''' <summary>Row and column of a cell event; the other event arguments add to it.</summary>
     Public Class CellChangingEventArgs
         Inherits EventArgs
-        Public ReadOnly Row As Integer
-        Public ReadOnly Col As Integer
-        Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer)
-            Row = Row_IN
-            Col = Col_IN
-        End Sub
+        Public Row As Integer
+        Public Col As Integer
     End Class
 
     Public Class RowColChangeEventArgs
         Inherits CellChangingEventArgs
-        Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer)
-            MyBase.New(Row_IN, Col_IN)
-        End Sub
     End Class
 
     Public Class ButtonClickEventArgs
         Inherits CellChangingEventArgs
         Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer)
-            MyBase.New(Row_IN, Col_IN)
+            Row = Row_IN
+            Col = Col_IN
         End Sub
     End Class
 
@@ -186,31 +181,19 @@ Public Class Grid
         Inherits CellChangingEventArgs
         Public Text As String
         Public Changed As Boolean
-        Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer, ByVal Text_IN As String)
-            MyBase.New(Row_IN, Col_IN)
-            Text = Text_IN
-        End Sub
     End Class
 
     ''' <summary>Raised when an edit ends; Cancel keeps the old text.</summary>
     Public Class SetCellTextEventArgs
         Inherits GetCellTextEventArgs
         Public Cancel As Boolean
-        Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer, ByVal Text_IN As String)
-            MyBase.New(Row_IN, Col_IN, Text_IN)
-        End Sub
     End Class
 
     Public Class OwnerDrawCellEventArgs
         Inherits CellChangingEventArgs
-        Public ReadOnly Graphics As Graphics
-        Public ReadOnly Bounds As Rectangle
+        Public Graphics As Graphics
+        Public Bounds As Rectangle
         Public Handled As Boolean
-        Public Sub New(ByVal Row_IN As Integer, ByVal Col_IN As Integer, ByVal Graphics_IN As Graphics, ByVal Bounds_IN As Rectangle)
-            MyBase.New(Row_IN, Col_IN)
-            Graphics = Graphics_IN
-            Bounds = Bounds_IN
-        End Sub
     End Class
 
     Public Event CellChanging(ByVal Sender As Object, ByVal e As CellChangingEventArgs)
@@ -462,7 +445,7 @@ Public Class Grid
 
     ''' <summary>The cell's text, asked of the owner through GetCellText.</summary>
     Private Function DisplayText(ByVal Row_IN As Integer, ByVal Col_IN As Integer) As String
-        Dim Args As New GetCellTextEventArgs(Row_IN, Col_IN, CellsM(Row_IN, Col_IN).Text)
+        Dim Args As New GetCellTextEventArgs With {.Row = Row_IN, .Col = Col_IN, .Text = CellsM(Row_IN, Col_IN).Text}
         RaiseEvent GetCellText(Me, Args)
         Return If(Args.Changed, Args.Text, CellsM(Row_IN, Col_IN).Text)
     End Function
@@ -498,7 +481,7 @@ Public Class Grid
     Private Sub CellPaint(ByVal Graphics_IN As Graphics, ByVal Row_IN As Integer, ByVal Col_IN As Integer, ByVal Text_IN As String)
         Dim Bounds As Rectangle = CellBounds(Row_IN, Col_IN)
         Dim GridCell As Cell = CellsM(Row_IN, Col_IN)
-        Dim Args As New OwnerDrawCellEventArgs(Row_IN, Col_IN, Graphics_IN, Bounds)
+        Dim Args As New OwnerDrawCellEventArgs With {.Row = Row_IN, .Col = Col_IN, .Graphics = Graphics_IN, .Bounds = Bounds}
         If DrawMode = DrawModeEnum.OwnerDraw Then RaiseEvent OwnerDrawCell(Me, Args)
         If Not Args.Handled Then
             Dim Fixed As Boolean = Row_IN = 0 OrElse Col_IN = 0
@@ -531,14 +514,14 @@ Public Class Grid
         If SelectCell_IN Then SelectionM = New Range(Me, Row_IN, Col_IN, Row_IN, Col_IN)
         If Row_IN = CurrentRowM AndAlso Col_IN = CurrentColM Then Return
         EditEnd(True)
-        RaiseEvent CellChanging(Me, New CellChangingEventArgs(Row_IN, Col_IN))
+        RaiseEvent CellChanging(Me, New CellChangingEventArgs With {.Row = Row_IN, .Col = Col_IN})
         CurrentRowM = Row_IN
         CurrentColM = Col_IN
         If Row_IN >= 1 AndAlso (Row_IN < TopRowM OrElse Row_IN > BottomRow) AndAlso VScrollM.Visible Then
             VScrollM.Value = Math.Min(Row_IN, VScrollM.Maximum)
         End If
         If Col_IN >= 1 AndAlso Col_IN < LeftColM AndAlso HScrollM.Visible Then HScrollM.Value = Col_IN
-        RaiseEvent RowColChange(Me, New RowColChangeEventArgs(Row_IN, Col_IN))
+        RaiseEvent RowColChange(Me, New RowColChangeEventArgs With {.Row = Row_IN, .Col = Col_IN})
         Redraw()
     End Sub
 
@@ -620,7 +603,7 @@ Public Class Grid
     ''' <summary>Raises SetCellText and keeps the text unless the owner cancels.</summary>
     Private Sub TextCommit(ByVal Row_IN As Integer, ByVal Col_IN As Integer, ByVal Text_IN As String)
         If Cell(Row_IN, Col_IN) Is Nothing Then Return
-        Dim Args As New SetCellTextEventArgs(Row_IN, Col_IN, Text_IN)
+        Dim Args As New SetCellTextEventArgs With {.Row = Row_IN, .Col = Col_IN, .Text = Text_IN}
         RaiseEvent SetCellText(Me, Args)
         If Not Args.Cancel Then CellsM(Row_IN, Col_IN).Text = Args.Text
         Redraw()
