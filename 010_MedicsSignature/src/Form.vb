@@ -46,18 +46,18 @@ Public Class Form
                 ' This probe only decides the folder. If Sign.bmp is missing here, every bitmap is
                 ' loaded from the fixed folder below.
                 MyPath = Application.StartupPath
-                sign = New Bitmap(MyPath & "\Sign.bmp")
+                sign = New Bitmap(Path.Combine(MyPath, "Sign.bmp"))
             Catch ex As Exception
                 MyPath = "C:\A_DB_DEVELOPMENT\TopazNET"
             End Try
 
             Try 'search in default path
                 If DBG Then MsgBox("Loading bitmaps from here:" & vbNewLine & MyPath, vbOKOnly, "Bitmaps files")
-                sign = New Bitmap(MyPath & "\Sign.bmp")
-                ok = New Bitmap(MyPath & "\OK.bmp")
-                clear = New Bitmap(MyPath & "\CLEAR.bmp")
+                sign = New Bitmap(Path.Combine(MyPath, "Sign.bmp"))
+                ok = New Bitmap(Path.Combine(MyPath, "OK.bmp"))
+                clear = New Bitmap(Path.Combine(MyPath, "CLEAR.bmp"))
                 ' If one load fails, the bitmaps after it stay Nothing.
-                please = New Bitmap(MyPath & "\Please.bmp")
+                please = New Bitmap(Path.Combine(MyPath, "Please.bmp"))
             Catch
                 MsgBox("Bitmaps not found.", vbOKOnly Or vbCritical, "ERROR")
                 'No need to exit. Should still work without bitmaps.
