@@ -81,10 +81,10 @@ Imports MedicsCommonLibrary.CommonCodeClass
         Dim RegistryLocationString As String
 
         'get the name of the 64-bit reg key HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\GARVOVAN\Filelocations
-        RegistryLocationString = "HKEY_LOCAL_MACHINE" & Path.DirectorySeparatorChar & "SOFTWARE" & Path.DirectorySeparatorChar & "Wow6432Node" & Path.DirectorySeparatorChar & "GARVOVAN" & Path.DirectorySeparatorChar & "Filelocations"
+        RegistryLocationString = "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\GARVOVAN\Filelocations"
 
         'get the value out of the registry
-        TempImageRegistryFolderObject = My.Computer.Registry.GetValue(RegistryLocationString, "CommonData", "")
+        TempImageRegistryFolderObject = My.Computer.Registry.GetValue(RegistryLocationString, "CommonData", Nothing)
 
         TempImageRegistryFolderString = ""
 
@@ -93,10 +93,10 @@ Imports MedicsCommonLibrary.CommonCodeClass
             '64-bit reg key doesn't exist, look for the 32-bit key HKEY_LOCAL_MACHINE\SOFTWARE\GARVOVAN\Filelocations
 
             'get the name of the 32-bit reg key HKEY_LOCAL_MACHINE\SOFTWARE\GARVOVAN\Filelocations
-            RegistryLocationString = "HKEY_LOCAL_MACHINE" & Path.DirectorySeparatorChar & "SOFTWARE" & Path.DirectorySeparatorChar & "GARVOVAN" & Path.DirectorySeparatorChar & "Filelocations"
+            RegistryLocationString = "HKEY_LOCAL_MACHINE\SOFTWARE\GARVOVAN\Filelocations"
 
             'get the value out of the registry
-            TempImageRegistryFolderObject = My.Computer.Registry.GetValue(RegistryLocationString, "CommonData", "")
+            TempImageRegistryFolderObject = My.Computer.Registry.GetValue(RegistryLocationString, "CommonData", Nothing)
 
             'convert the object to a folder name
             If TempImageRegistryFolderObject Is Nothing Then

@@ -16,14 +16,17 @@ Public Class MumpsStandInProcess
             Me.Port = CType(probe.LocalEndpoint, IPEndPoint).Port
             probe.Stop()
         End If
-        Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MumpsStandIn.exe")
-        Dim arguments As String = Me.Port & " 120 " & options
-        Dim onMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
-        Dim info As New ProcessStartInfo(If(onMono, "mono", exe), If(onMono, """" & exe & """ ", "") & arguments) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        StandIn = Process.Start(info)
+        StandIn = Process.Start(ProgramStartInfo("MumpsStandIn.exe", Me.Port & " 120 " & options))
         StandIn.StandardOutput.ReadLine()
     End Sub
+
+    ' A program built beside the tests, run by Mono where the tests run on it; its output is read by the test.
+    Public Shared Function ProgramStartInfo(exeName As String, arguments As String) As ProcessStartInfo
+        Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exeName)
+        Dim onMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+        Return New ProcessStartInfo(If(onMono, "mono", exe), If(onMono, """" & exe & """ ", "") & arguments) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not StandIn.HasExited Then StandIn.Kill()
