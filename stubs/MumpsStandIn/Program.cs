@@ -6,6 +6,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -25,11 +26,11 @@ namespace MumpsStandIn
                 return 2;
             }
             int seconds = 0;
-            foreach (string arg in args)
+            foreach (string arg in args.Skip(1))
             {
                 if (arg.StartsWith("images=", StringComparison.OrdinalIgnoreCase)) Requests.ImagesFolder = arg.Substring(7);
                 else if (arg.StartsWith("users=", StringComparison.OrdinalIgnoreCase)) Requests.Seats = int.Parse(arg.Substring(6));
-                else if (arg != args[0]) seconds = int.Parse(arg);
+                else seconds = int.Parse(arg);
             }
             var listener = new TcpListener(IPAddress.Loopback, port);
             listener.Start();
@@ -128,10 +129,10 @@ namespace MumpsStandIn
             return buffer;
         }
 
-        // Splits data into rows no longer than a large row.
-        public static IEnumerable<byte[]> Chunks(byte[] data, int header)
+        // Splits data into pieces that fit a large row after the 5-byte "|OK||".
+        public static IEnumerable<byte[]> Chunks(byte[] data)
         {
-            int size = LargeMax - header;
+            int size = LargeMax - 5;
             for (int start = 0; start == 0 || start < data.Length; start += size)
             {
                 var chunk = new byte[Math.Min(size, data.Length - start)];

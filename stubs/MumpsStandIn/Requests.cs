@@ -53,7 +53,7 @@ namespace MumpsStandIn
             return row;
         }
 
-        static List<byte[]> Rows(byte[] data) => Program.Chunks(data, 5).Select(Ok).ToList();
+        static List<byte[]> Rows(byte[] data) => Program.Chunks(data).Select(Ok).ToList();
 
         // USERCODE|user<TAB>password<TAB>entity<TAB>product version|listener port|client version
         // answers handle:telnet user:telnet password:license:SERVER=version:invoke:OS:...:USERCNT-x|message|update file
