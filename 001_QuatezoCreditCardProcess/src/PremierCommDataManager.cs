@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 
 namespace Quatezo.CreditCardProcess
@@ -37,15 +38,15 @@ namespace Quatezo.CreditCardProcess
 
         public static DataTable CommGetDataAsDataTable(OperationType operation, PremierCommServer server, string key, string parameters)
         {
-            string[] rows = server.GetDataArray(Request(operation, key, parameters));
+            List<string> rows = server.GetDataArray(Request(operation, key, parameters));
             DataTable table = new DataTable(operation.ToString());
-            if (rows.Length > 0)
+            if (rows.Count > 0)
             {
                 foreach (string column in rows[0].Split('\t'))
                 {
                     table.Columns.Add(column);
                 }
-                for (int i = 1; i < rows.Length; i++)
+                for (int i = 1; i < rows.Count; i++)
                 {
                     table.Rows.Add(rows[i].Split('\t'));
                 }

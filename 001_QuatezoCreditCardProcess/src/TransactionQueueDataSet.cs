@@ -52,7 +52,6 @@ namespace Quatezo.CreditCardProcess
             {
                 table.Columns.Add((string)columns[i], (Type)columns[i + 1]);
             }
-            table.PrimaryKey = new DataColumn[] { table.Columns["ID"] };
             return table;
         }
     }
