@@ -242,7 +242,7 @@ namespace CreditCardPostingUI
             {
                 validater.Append("Database directory cannot be empty\n");
             }
-            if (AppUser.Length == 0)
+            if (String.IsNullOrEmpty(AppUser))
             {
                 validater.Append("Username cannot be empty\n");
             }
