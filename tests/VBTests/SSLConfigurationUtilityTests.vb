@@ -25,8 +25,8 @@ Public Class SSLConfigurationUtilityTests
                          File.ReadAllLines(ConfigFile))
 
             File.WriteAllLines(ConfigFile, {"cert=mine.pem", "[other]", "accept=1", "[MUMPS]", "connect = old:1"})
-            Run("/configfile:" & ConfigFile & " /ServerIP:10.1.2.3 /SERVERPORT:6001 /LOCALPORT:5002")
-            Assert.Equal({"cert=mine.pem", "key=cert/VALLENEXKeyC.pem", "[other]", "accept=1", "[MUMPS]", "connect =10.1.2.3:6001", "accept=5002"},
+            Run("/configfile:" & ConfigFile & " /ServerIP:127.0.0.1 /SERVERPORT:6001 /LOCALPORT:5002")
+            Assert.Equal({"cert=mine.pem", "key=cert/VALLENEXKeyC.pem", "[other]", "accept=1", "[MUMPS]", "connect =127.0.0.1:6001", "accept=5002"},
                          File.ReadAllLines(ConfigFile))
         Finally
             Directory.Delete(Folder, True)
