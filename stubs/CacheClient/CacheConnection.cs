@@ -63,7 +63,7 @@ namespace InterSystems.Data.CacheClient
                     attach.CommandText = "ATTACH DATABASE @file AS MedicsElite";
                     attach.Parameters.AddWithValue("@file", Path.Combine(_folder, "MedicsElite.db3"));
                     attach.ExecuteNonQuery();
-                    attach.CommandText = MedicsEliteSchema.Tables;
+                    attach.CommandText = MedicsEliteSchema.Tables + MedicsEliteRefundSchema.Tables;
                     attach.ExecuteNonQuery();
                 }
             }

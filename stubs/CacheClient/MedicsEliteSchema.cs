@@ -77,7 +77,7 @@ namespace InterSystems.Data.CacheClient
         internal static string Procedure(string name)
         {
             string text;
-            if (!Procedures.TryGetValue(name, out text))
+            if (!Procedures.TryGetValue(name, out text) && !MedicsEliteRefundSchema.Procedures.TryGetValue(name, out text))
             {
                 throw new CacheException("Unknown stored procedure " + name);
             }
