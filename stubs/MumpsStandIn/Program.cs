@@ -2,7 +2,7 @@
 // 127.0.0.1:<port>, reads length-prefixed requests "user<TAB>handle<TAB>entity|GET|..." and answers rows
 // "|OK||..." closed by "|END|" (each row after the 8-character window handle for immediate/address requests).
 // Runs until stopped, or for the given seconds.
-// Run: mono MumpsStandIn.exe <port> [seconds] [images=<folder>] [users=<n>]
+// Run: mono MumpsStandIn.exe <port> [seconds] [images=<folder>] [users=<n>] [cache=<server>:<port>:<namespace>]
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -22,7 +22,7 @@ namespace MumpsStandIn
         {
             if (args.Length < 1 || !int.TryParse(args[0], out int port))
             {
-                Console.Error.WriteLine("usage: MumpsStandIn <port> [seconds] [images=<folder>] [users=<n>]");
+                Console.Error.WriteLine("usage: MumpsStandIn <port> [seconds] [images=<folder>] [users=<n>] [cache=<server>:<port>:<namespace>]");
                 return 2;
             }
             int seconds = 0;
@@ -30,6 +30,7 @@ namespace MumpsStandIn
             {
                 if (arg.StartsWith("images=", StringComparison.OrdinalIgnoreCase)) Requests.ImagesFolder = arg.Substring(7);
                 else if (arg.StartsWith("users=", StringComparison.OrdinalIgnoreCase)) Requests.Seats = int.Parse(arg.Substring(6));
+                else if (arg.StartsWith("cache=", StringComparison.OrdinalIgnoreCase)) CreditCard.Cache = arg.Substring(6).Split(':');
                 else seconds = int.Parse(arg);
             }
             var listener = new TcpListener(IPAddress.Loopback, port);

@@ -32,6 +32,7 @@ namespace MumpsStandIn
                 case "GET USERCODE": return Logon(session, fields);
                 case "SET ADDHNDL": return AddHandle(session);
                 case "GET LOGOFF": return Logoff(request.Handle);
+                case "GET CC": return CreditCard.Answer(request.Text);
                 case "GET TRAN" when fields.Length > 2 && fields[1].ToUpperInvariant() == "IMAGES":
                     return fields[2] == "*" ? ImageList() : ImageFile(fields[2]);
             }

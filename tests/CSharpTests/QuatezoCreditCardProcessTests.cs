@@ -47,28 +47,33 @@ namespace CSharpTests
     [Collection("Payment gateway")]
     public class QuatezoCreditCardProcessTests
     {
-        const string Queue = "MedicsElite.CreditCardTransactionQueue";
+        internal const string Queue = "MedicsElite.CreditCardTransactionQueue";
         const string Swipe = "%B4111111111111111^DOE/JOHN^3012101?;4111111111111111=3012101?";
         readonly Database _db = new Database("127.0.0.1", 1972, "T" + Guid.NewGuid().ToString("N"), "", "");
 
-        PaymentGatewayInfo Merchant()
+        internal static void Sql(Database db, string text)
         {
-            return new PaymentGatewayInfo { MerchantId = "7777", RegKey = "KEY", MerchantCode = "M1", MerchantName = "Clinic" };
-        }
-
-        /// <summary>A sale of 25.00 on account 1234 (which exists), made as 007 makes the business object.</summary>
-        CreditCardPostingBL Sale(string swipe = Swipe)
-        {
-            using (CacheConnection conn = _db.GetConnection())
+            using (CacheConnection conn = db.GetConnection())
             using (CacheCommand cmd = conn.CreateCommand())
             {
                 conn.Open();
-                cmd.CommandText = "INSERT OR IGNORE INTO MedicsElite.Account(account, name) VALUES(1234, 'DOE')";
+                cmd.CommandText = text;
                 cmd.ExecuteNonQuery();
             }
+        }
+
+        CreditCardPostingBL Sale(string swipe = Swipe)
+        {
+            return NewSale(_db, swipe);
+        }
+
+        /// <summary>A sale of 25.00 on account 1234 (which exists), made as 007 makes the business object.</summary>
+        internal static CreditCardPostingBL NewSale(Database db, string swipe = Swipe)
+        {
+            Sql(db, "INSERT OR IGNORE INTO MedicsElite.Account(account, name) VALUES(1234, 'DOE')");
             CreditCardPostingBL bl = new CreditCardPostingBL();
-            bl.UpdateDbConnection(_db.Server, _db.Port, _db.Directory, "", "", "tester", 3);
-            bl.GatewayInfo = Merchant();
+            bl.UpdateDbConnection(db.Server, db.Port, db.Directory, "", "", "tester", 3);
+            bl.GatewayInfo = new PaymentGatewayInfo { MerchantId = "7777", RegKey = "KEY", MerchantCode = "M1", MerchantName = "Clinic" };
             bl.ExtractCardData(swipe);
             bl.Account = "1234";
             bl.Amount = 25.00m;
@@ -77,7 +82,7 @@ namespace CSharpTests
             return bl;
         }
 
-        DataRow QueueRow(CreditCardPostingBL bl)
+        internal static DataRow QueueRow(CreditCardPostingBL bl)
         {
             return bl.GetTransactionSummary(Queue, DateTime.Today, DateTime.Today).TransactionQueue.Rows[0];
         }
@@ -217,16 +222,20 @@ namespace CSharpTests
         [Fact]
         public void MerchantAndSelectionRecordsAreSavedLoadedAndDeleted()
         {
-            PaymentGatewayManager manager = new PaymentGatewayManager(_db, "MedicsElite.PaymentGateway", "MedicsElite.PaymentGatewaySelection");
+            SaveLoadAndDeleteMerchantRecords(new PaymentGatewayManager(_db, "MedicsElite.PaymentGateway", "MedicsElite.PaymentGatewaySelection"), _db);
+        }
+
+        internal static void SaveLoadAndDeleteMerchantRecords(PaymentGatewayManager manager, Database db)
+        {
             PaymentGatewayInfo merchant = manager.CreateNewGatewayInfo();
             merchant.MerchantId = "7777";
             merchant.RegKey = "KEY";
             merchant.MerchantCode = "M1";
-            Assert.True(merchant.SaveRecord(_db));
+            Assert.True(merchant.SaveRecord(db));
             PaymentGatewaySelection rule = manager.CreateNewGatewaySelection();
             rule.MerchantCode = "M1";
             rule.UserName = "bob";
-            Assert.True(rule.SaveRecord(_db));
+            Assert.True(rule.SaveRecord(db));
 
             manager.LoadRecord();
             Assert.Equal("M1 - 7777", manager.GatewayList.DataSource.Single().ToString());
@@ -235,13 +244,13 @@ namespace CSharpTests
             PaymentGatewayInfo info = manager.GetGatewayInfo(found);
             info.MerchantName = "Clinic";
             Assert.True(info.IsModified());
-            Assert.True(info.SaveRecord(_db));
-            Assert.True(found.DeleteRecord(_db));
+            Assert.True(info.SaveRecord(db));
+            Assert.True(found.DeleteRecord(db));
 
             manager.LoadRecord();
             Assert.Equal("Clinic", ((PaymentGatewayInfo)manager.GatewayList.DataSource.Single()).MerchantName);
             Assert.Empty(manager.GatwaySelectionList.DataSource);
-            Assert.True(((PaymentGatewayInfo)manager.GatewayList.DataSource[0]).DeleteRecord(_db));
+            Assert.True(((PaymentGatewayInfo)manager.GatewayList.DataSource[0]).DeleteRecord(db));
         }
     }
 }
