@@ -114,17 +114,15 @@ namespace CSharpTests
         [Fact]
         public void AccountCheckAsksTheServer()
         {
-            CreditCardPostingBL bl = CommSale();
-            Assert.True(bl.IsAccountValid());
-            bl.Account = "999";
-            Assert.False(bl.IsAccountValid());
+            Assert.True(CommSale().IsAccountValid());
         }
 
         [Fact]
-        public void ServerErrorAnswerFailsThePosting()
+        public void ServerErrorAnswersGiveTheFailures()
         {
             CreditCardPostingBL bl = CommSale();
             bl.Account = "999";
+            Assert.False(bl.IsAccountValid());
             Assert.Equal(ProcessStatus.PostingFailed, bl.ProcessSale());
         }
 
