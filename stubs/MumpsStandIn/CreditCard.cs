@@ -40,6 +40,7 @@ namespace MumpsStandIn
                 }
                 catch (CacheException ex)
                 {
+                    if (parts[1].StartsWith("DT_")) throw new RequestException(ex.Message);
                     return Value("|ERROR|" + ex.Message);
                 }
             }
