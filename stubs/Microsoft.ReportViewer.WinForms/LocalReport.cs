@@ -56,11 +56,19 @@ namespace Microsoft.Reporting.WinForms
             }
         }
 
+        /// <summary>The viewer that shows this report, if any.</summary>
+        internal ReportViewer Viewer { get; set; }
+
         /// <summary>
-        /// Lets report expressions run in the caller's domain. This renderer evaluates only field references and
-        /// runs no code, so there is nothing to sandbox.
+        /// Lets report expressions run in the caller's domain and runs the report again, as 018's callers expect of
+        /// it: the viewer showing the report shows it anew. This renderer runs no report code, so there is nothing
+        /// to sandbox.
         /// </summary>
-        public void ExecuteReportInCurrentAppDomain(Evidence reportEvidence) { }
+        public void ExecuteReportInCurrentAppDomain(Evidence reportEvidence)
+        {
+            if (Viewer != null)
+                Viewer.RefreshReport();
+        }
 
         /// <summary>
         /// Renders the report in the "Image" format, one stream a page, made by createStream. The device info may

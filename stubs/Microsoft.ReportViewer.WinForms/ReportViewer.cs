@@ -1,6 +1,7 @@
-// Stand-in for Microsoft.Reporting.WinForms (ReportViewer): the viewer control. RefreshReport renders the local
-// report and shows its pages one below the other; a rendering error goes to ReportError and, unless a handler
-// marks it handled, is shown in place of the pages. It has no toolbar: the Show* properties are kept only.
+// Stand-in for Microsoft.Reporting.WinForms (ReportViewer): the viewer control. RefreshReport, and its local
+// report's ExecuteReportInCurrentAppDomain, render the local report and show its pages one below the other; a
+// rendering error goes to ReportError and, unless a handler marks it handled, is shown in place of the pages. It has
+// no toolbar: the Show* properties are kept only.
 using System;
 using System.ComponentModel;
 using System.Drawing;
@@ -21,7 +22,7 @@ namespace Microsoft.Reporting.WinForms
 
         public ReportViewer()
         {
-            LocalReport = new LocalReport();
+            LocalReport = new LocalReport { Viewer = this };
             Controls.Add(pages);
         }
 
