@@ -1022,6 +1022,8 @@ namespace RefundCheckUI {
 			this.tsTxtCheckNo.MaxLength = 10;
 			this.tsTxtCheckNo.Name = "tsTxtCheckNo";
 			this.tsTxtCheckNo.Size = new Size(100, 25);
+			// Mono sizes a ToolStripTextBox by its text; the minimum keeps the box as wide as designed.
+			this.tsTxtCheckNo.TextBox.MinimumSize = new Size(100, 0);
 			this.tsTxtCheckNo.ToolTipText = "Enter starting check number ( Numbers only ) and click Apply";
 			// 
 			// tsApply
