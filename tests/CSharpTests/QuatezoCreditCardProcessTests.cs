@@ -1,10 +1,7 @@
 using System;
 using System.Data;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net.Sockets;
-using System.Threading;
 using System.Xml.Serialization;
 using InterSystems.Data.CacheClient;
 using Quatezo.CreditCardProcess;
@@ -14,30 +11,10 @@ using Xunit;
 namespace CSharpTests
 {
     /// <summary>Runs the SOAP stand-in on the port the 001 settings name, for the tests of the payment gateway.</summary>
-    public sealed class PaymentGatewayStandIn : IDisposable
+    public sealed class PaymentGatewayStandIn : SoapStandInFixture
     {
-        readonly Process _process;
-
-        public PaymentGatewayStandIn()
+        public PaymentGatewayStandIn() : base(18461)
         {
-            string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SoapStandIn.exe");
-            _process = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" 18461 600") { UseShellExecute = false });
-            for (int i = 0; i < 100; i++)
-            {
-                try
-                {
-                    using (new TcpClient("127.0.0.1", 18461)) return;
-                }
-                catch (SocketException)
-                {
-                    Thread.Sleep(100);
-                }
-            }
-        }
-
-        public void Dispose()
-        {
-            _process.Kill();
         }
     }
 

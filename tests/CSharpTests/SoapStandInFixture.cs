@@ -1,5 +1,5 @@
 // Test helper for the parts that call SOAP services: starts the SOAP stand-in (stubs/SoapStandIn) on 127.0.0.1:18041
-// for the tests of one collection, and runs a program's Main in this process (in an AppDomain of its own) with the stand-in registry.
+// (or, for a subclass, on the port its part's settings name) for the tests of one collection, and runs a program's Main in this process (in an AppDomain of its own) with the stand-in registry.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -8,26 +8,30 @@ using Xunit;
 
 namespace CSharpTests
 {
-    public sealed class SoapStandInFixture : IDisposable
+    public class SoapStandInFixture : IDisposable
     {
         public const int Port = 18041;
         readonly Process standIn;
 
-        public SoapStandInFixture()
+        public SoapStandInFixture() : this(Port)
         {
-            string dir = AppDomain.CurrentDomain.BaseDirectory;
-            standIn = Process.Start(new ProcessStartInfo("mono", "SoapStandIn.exe " + Port + " 300")
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(root, "stubs", "registry")))
+                root = Path.GetDirectoryName(root);
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(root, "stubs", "registry"));
+        }
+
+        /// <summary>Starts the stand-in on the given port for 300 s and waits until it listens.</summary>
+        protected SoapStandInFixture(int port)
+        {
+            standIn = Process.Start(new ProcessStartInfo("mono", "SoapStandIn.exe " + port + " 300")
             {
-                WorkingDirectory = dir,
+                WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory,
                 UseShellExecute = false,
                 RedirectStandardOutput = true,
             });
             if (standIn.StandardOutput.ReadLine() == null)
-                throw new InvalidOperationException("The SOAP stand-in did not start (port " + Port + " in use?)");
-            string root = dir;
-            while (!Directory.Exists(Path.Combine(root, "stubs", "registry")))
-                root = Path.GetDirectoryName(root);
-            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(root, "stubs", "registry"));
+                throw new InvalidOperationException("The SOAP stand-in did not start (port " + port + " in use?)");
         }
 
         /// <summary>
