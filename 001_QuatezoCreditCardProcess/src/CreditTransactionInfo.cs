@@ -1165,7 +1165,7 @@ namespace Quatezo.CreditCardProcess
 
         private void LogInIsolatedStorage()
         {
-            XmlSerializer ser = new XmlSerializer(typeof(CreditTransactionInfo));
+            XmlSerializer ser = new XmlSerializer(GetType());
             IsolatedStorageFile isoStore = IsolatedStorageFile.GetMachineStoreForAssembly();
             try
             {

@@ -65,14 +65,23 @@ namespace CreditCardPostingUI
         }
 
         /// <summary>
-        /// Shows where the chosen merchant is remembered for this user, this computer or the entity, or a new
-        /// selection of it.
+        /// Shows where the chosen merchant is remembered for this user, this computer or one of the entities
+        /// Setup offers, or a new selection of it.
         /// </summary>
         void ShowSelection()
         {
             PaymentGatewayInfo merchant = (PaymentGatewayInfo)_manager.GatewayList.DataSource[_gatewayList.SelectedIndex];
-            PaymentGatewaySelection selection = _manager.FindGatewaySelection(_request.Entity, _request.AppUser, Environment.MachineName);
-            if (selection == null || selection.MerchantCode != merchant.MerchantCode)
+            PaymentGatewaySelection selection = null;
+            foreach (PaymentGatewaySelection rule in _manager.GetGatewaySelectionList(merchant.MerchantCode).DataSource)
+            {
+                if (rule.UserName == _request.AppUser || rule.SystemId == Environment.MachineName
+                    || (rule.Entity != 0 && Array.IndexOf(_request.GetEntityList(), rule.Entity.ToString()) >= 0))
+                {
+                    selection = rule;
+                    break;
+                }
+            }
+            if (selection == null)
             {
                 selection = _manager.CreateNewGatewaySelection();
                 selection.MerchantCode = merchant.MerchantCode;

@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.IO;
+using System.Linq;
 using CreditCardPostingUI;
 using InterSystems.Data.CacheClient;
 using Quatezo.CreditCardProcess;
@@ -40,6 +41,40 @@ namespace CSharpTests
             Assert.Equal(3, row["Entity"]);
             Assert.Equal(25.00m, row["Amount"]);
             Assert.Equal(1, row["Posted"]);
+        }
+
+        [Fact]
+        public void SetupShowsTheChosenMerchantsOwnRule()
+        {
+            Database db = new Database("127.0.0.1", 1972, _nsp, "", "");
+            PaymentGatewayManager manager = new PaymentGatewayManager(db, "MedicsElite.PaymentGateway", "MedicsElite.PaymentGatewaySelection");
+            foreach (string code in new[] { "M1", "M2" })
+            {
+                PaymentGatewayInfo merchant = manager.CreateNewGatewayInfo();
+                merchant.MerchantCode = merchant.MerchantId = merchant.RegKey = code;
+                merchant.SaveRecord(db);
+                PaymentGatewaySelection rule = manager.CreateNewGatewaySelection();
+                rule.MerchantCode = code;
+                if (code == "M1")
+                    rule.UserName = "alice";
+                else
+                    rule.Entity = 5;
+                rule.SaveRecord(db);
+            }
+            string path = Path.GetTempFileName();
+            File.WriteAllText(path, "<CCTransArgs><NSP>" + _nsp + "</NSP><USER>bob</USER><ENT>3</ENT><EL>3</EL><EL>5</EL>" +
+                "<RTYPE>Setup</RTYPE><ELITEMODE>false</ELITEMODE></CCTransArgs>");
+            using (CreditCardPostingForm form = new CreditCardPostingForm(Program.ReadArgs(path)))
+            {
+                GatewaySelectionControl shown = form.Controls.OfType<GatewaySelectionControl>().Single();
+                Assert.True(shown.DataSource.IsNew());
+                GatewayListControl list = form.Controls.OfType<GatewayListControl>().Single();
+                list.SelectedIndex = 1;
+                list.ReloadList();
+                Assert.Equal("M2", shown.DataSource.MerchantCode);
+                Assert.Equal(5, shown.DataSource.Entity);
+                Assert.False(shown.DataSource.IsNew());
+            }
         }
 
         [Fact]

@@ -1,7 +1,10 @@
 using System;
 using System.Data;
 using System.IO;
+using System.IO.IsolatedStorage;
+using System.Configuration;
 using System.Linq;
+using System.Security.Policy;
 using System.Xml.Serialization;
 using InterSystems.Data.CacheClient;
 using Quatezo.CreditCardProcess;
@@ -194,6 +197,38 @@ namespace CSharpTests
             }
             File.Delete(file);
             Directory.Delete(folder);
+        }
+
+        [Fact]
+        public void GatewayErrorDumpHoldsTheTransaction()
+        {
+            CreditCardPostingBL bl = Sale();
+            Assert.Equal(ProcessStatus.Success, bl.ProcessSale());
+            var settings = (ApplicationSettingsBase)typeof(CreditCardPostingBL).Assembly
+                .GetType("Quatezo.CreditCardProcess.Properties.Settings").GetProperty("Default").GetValue(null);
+            const string Url = "Quatezo_CreditCardProcess_com_primerchants_CreditCardService_CreditCard";
+            object gateway = settings[Url];
+            settings[Url] = "http://127.0.0.1:1/CreditCard.asmx";
+            try
+            {
+                bl.TypeOfTransaction = CreditCardTransType.CreditCardVoid;
+                Assert.Equal(ProcessStatus.Failed, bl.ProcessVoid());
+            }
+            finally
+            {
+                settings[Url] = gateway;
+            }
+            object library = typeof(CreditCardPostingBL).Assembly.Evidence.Cast<object>().OfType<Url>().Single();
+            using (IsolatedStorageFile store = IsolatedStorageFile.GetStore(IsolatedStorageScope.Machine | IsolatedStorageScope.Assembly, null, library))
+            {
+                string dump = "Quatezo\\" + store.GetFileNames("Quatezo\\*.cdt").Max();
+                using (var stream = new IsolatedStorageFileStream(dump, FileMode.Open, store))
+                {
+                    var saved = (CreditCardPostingBL)new XmlSerializer(typeof(CreditCardPostingBL)).Deserialize(stream);
+                    Assert.Equal(bl.TransactionId, saved.TransactionId);
+                }
+                store.DeleteFile(dump);
+            }
         }
 
         [Fact]
