@@ -59,7 +59,7 @@ Option Strict On
 
         ' A full packet starts with the class header. With nothing pending it is taken whole and
         ' not merged again; otherwise only its application info replaces the pending one and its
-        ' trace text goes through the merge below.
+        ' trace info (source, ID, text and stack) goes through the merge below.
         If NewMessage.StartsWith(TraceMessageClass.ClassName) Then
             Dim NewTraceMessage As New TraceMessageClass(NewMessage)
             If TraceMessage Is Nothing Then
@@ -67,7 +67,7 @@ Option Strict On
                 NewFlag = True
             Else
                 TraceMessage.ApplicationInfo = NewTraceMessage.ApplicationInfo
-                NewMessage = NewTraceMessage.TraceInfo.MessageText
+                NewMessage = NewTraceMessage.TraceInfo.ToString
             End If
         Else
             ' Plain text with nothing pending starts an empty packet to merge into.

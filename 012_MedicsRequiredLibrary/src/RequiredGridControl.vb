@@ -1921,7 +1921,7 @@ Partial Public Class RequiredGridControl
     Public Overridable Sub SelectRow(ByVal RowIndexInteger_IN As Integer)
         TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
 
-        If RowIndexInteger_IN >= 1 AndAlso RowIndexInteger_IN < Rows Then
+        If RowIndexInteger_IN >= 1 AndAlso RowIndexInteger_IN <= Rows Then
             Range(RowIndexInteger_IN, 1, RowIndexInteger_IN, Cols).SelectCells()
         End If
 

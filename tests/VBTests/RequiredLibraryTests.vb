@@ -223,6 +223,14 @@ Public Class RequiredLibraryTests
     End Sub
 
     <Fact>
+    Public Sub GridSelectsAnyDataRow()
+        Dim Grid As RequiredGridControl = ParsedGrid()
+        Grid.SelectRow(1)
+        Grid.SelectRow(Grid.Rows)
+        Assert.Equal(2, Grid.RowFirstSelectedIndex)
+    End Sub
+
+    <Fact>
     Public Sub GridHighlightFollowsCurrentRow()
         Dim Grid As RequiredGridControl = ParsedGrid()
         Using TestForm As Form = Shown(Grid)

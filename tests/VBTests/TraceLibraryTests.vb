@@ -28,6 +28,18 @@ Public Class TraceLibraryTests
     End Sub
 
     <Fact>
+    Public Sub ThrownExceptionsStackReachesTheLog()
+        Dim marker As String = Guid.NewGuid.ToString("N")
+        Try
+            Throw New InvalidOperationException("thrown " & marker)
+        Catch ex As InvalidOperationException
+            Dim source As New TraceSourceClass(New ApplicationInfoClass, "VBTESTS", SourceLevels.All)
+            source.TraceException(9, ex)
+        End Try
+        Assert.Contains("TraceLibraryTests.ThrownExceptionsStackReachesTheLog", LogLines(marker).Single.Split(ControlChars.Tab)(9))
+    End Sub
+
+    <Fact>
     Public Sub ExcludedSourceIsDropped()
         Dim marker As String = Guid.NewGuid.ToString("N")
         Dim excluded As New TraceSourceClass(New ApplicationInfoClass, "VBTESTSEXCLUDED", SourceLevels.All)
