@@ -118,6 +118,8 @@ namespace ImageToPdf
                 pgCount = b.GetFrameCount(FrameDimension.Page);
                 Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);//default to a4 normal portrait
 
+                // The package does not close the stream it is given when the document closes.
+                System.IO.FileStream part = null;
                
                 try
                 {
@@ -171,6 +173,7 @@ namespace ImageToPdf
                                 if (pb > 0)
                                 {
                                     document.Close();
+                                    part.Close();
                                 }
                             
                                 string fileprefix = lastfile;
@@ -183,7 +186,7 @@ namespace ImageToPdf
                                     // If the file cannot be created, for example while it is open
                                     // elsewhere, parts already written stay on disk and remain
                                     // listed in outputs.
-                                    PdfWriter.GetInstance(document, new System.IO.FileStream(path, System.IO.FileMode.Create));
+                                    PdfWriter.GetInstance(document, part = new System.IO.FileStream(path, System.IO.FileMode.Create));
                                 }
                                 catch (System.IO.IOException ex)
                                 {
@@ -280,6 +283,10 @@ namespace ImageToPdf
                 {
                     return false;
                 }
+                finally
+                {
+                    part?.Close();
+                }
             }
             else
             {
@@ -299,7 +306,8 @@ namespace ImageToPdf
         {
             Image b = Image.FromFile(img);
             Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);
-            PdfWriter.GetInstance(document, new System.IO.FileStream(filename, System.IO.FileMode.Create));
+            using System.IO.FileStream stream = new System.IO.FileStream(filename, System.IO.FileMode.Create);
+            PdfWriter.GetInstance(document, stream);
             document.Open();
             iTextSharp.text.Image i = iTextSharp.text.Image.GetInstance(img);
             if (i.Width > i.Height)
@@ -361,7 +369,8 @@ namespace ImageToPdf
             Image b = Image.FromFile(img);
             Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);
 
-            PdfWriter.GetInstance(document, new System.IO.FileStream(file, System.IO.FileMode.Create));
+            using System.IO.FileStream stream = new System.IO.FileStream(file, System.IO.FileMode.Create);
+            PdfWriter.GetInstance(document, stream);
             document.Open();
 
             foreach (Guid gd in b.FrameDimensionsList)

@@ -472,8 +472,8 @@ namespace ImageToPdf
 
         private void btnForward_Click(object sender, EventArgs e)
         {
-            // Paging is bounded by pgCount, which Convert also sets.
-            if (UtilsRef.pgCount > pointer +1)
+            // Paging is bounded by the loaded file's pages, whatever was converted meanwhile.
+            if (UtilsRef.tiffimages?.Length > pointer +1)
             {
                 pointer++;
             }

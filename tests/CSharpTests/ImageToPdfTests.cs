@@ -6,6 +6,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
+using System.Windows.Forms;
 using ImageToPdf;
 using iTextSharp.text.pdf;
 using Xunit;
@@ -58,6 +59,34 @@ namespace CSharpTests
             string tif = WriteTiff(Path.Combine(dir, "fax.tif"), 3);
             ConversionUtils utils = new ConversionUtils { SplitNumPages = 2 };
             Assert.Equal(new[] { 2, 1 }, Convert(utils, tif, "fax_1.pdf", "fax_2.pdf"));
+        }
+
+        [Theory]
+        [InlineData(1, 0, new[] { "fax.pdf" })]
+        [InlineData(3, 0, new[] { "local.pdf" })]
+        [InlineData(3, 2, new[] { "fax_1.pdf", "fax_2.pdf" })]
+        public void Convert_Again_RewritesWholeFiles(int pages, int split, string[] expected)
+        {
+            string tif = WriteTiff(Path.Combine(dir, "fax.tif"), pages);
+            ConversionUtils utils = new ConversionUtils { SplitNumPages = split };
+            int[] first = Convert(utils, tif, expected);
+            Assert.Equal(first, Convert(utils, tif, expected));
+        }
+
+        [Fact]
+        public void Forward_StopsAtTheLoadedFilesLastPage_WhateverWasConverted()
+        {
+            ConversionUtils utils = new ConversionUtils();
+            utils.LoadImageFile(WriteTiff(Path.Combine(dir, "fax.tif"), 3));
+            Convert(utils, WriteTiff(Path.Combine(dir, "big.tif"), 5), "local.pdf");
+            using (Form form = (Form)Activator.CreateInstance(typeof(ConversionUtils).Assembly.GetType("ImageToPdf.frmMain"), utils))
+            {
+                form.Show();
+                ((Button)form.Controls.Find("btnOriginal", true)[0]).PerformClick();
+                for (int k = 0; k < 3; k++)
+                    ((Button)form.Controls.Find("btnForward", true)[0]).PerformClick();
+                Assert.Equal("3", form.Controls.Find("lblPage", true)[0].Text);
+            }
         }
 
         [Theory]
