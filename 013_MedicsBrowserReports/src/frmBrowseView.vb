@@ -207,12 +207,7 @@ Public Class frmBrowseView
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub cmdPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPreview.Click
-        Try
-            WB.ShowPrintPreviewDialog()
-        Catch ex As Exception
-            ' A browser without print support (Mono's has none) reports it instead of ending the program.
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Print Preview")
-        End Try
+        WB.ShowPrintPreviewDialog()
     End Sub
 
     ''' <summary>
