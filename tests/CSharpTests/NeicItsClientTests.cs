@@ -35,14 +35,16 @@ namespace CSharpTests
             Assert.Contains("ST*271*0001*005010X279A1~BHT*0022*11*", File.ReadAllText(output));
         }
 
-        [Fact]
-        public void McdPutIsFetchedByGetMcd()
+        [Theory]
+        [InlineData("MCD")]
+        [InlineData("ELR")]
+        public void PutIsFetchedByItsGet(string code)
         {
-            string input = Path.Combine(dir, "claims.837"), output = Path.Combine(dir, "fetched.837");
-            File.WriteAllText(input, "ISA*00*CLAIMS~");
-            Assert.Contains("STATUSCODE=0", Run("/msg:MCD", "/pass:secret", "/in:" + input));
-            Assert.Contains("Report downloaded as " + output, Run("/msg:GETMCD", "/pass:secret", "/out:" + output));
-            Assert.Equal("ISA*00*CLAIMS~", File.ReadAllText(output));
+            string input = Path.Combine(dir, "upload.x12"), output = Path.Combine(dir, "fetched.x12");
+            File.WriteAllText(input, "ISA*00*" + code + "~");
+            Assert.Contains("STATUSCODE=0", Run("/msg:" + code, "/pass:secret", "/in:" + input, "/out:" + Path.Combine(dir, "reply")));
+            Assert.Contains("Report downloaded as " + output, Run("/msg:GET" + code, "/pass:secret", "/out:" + output));
+            Assert.Equal("ISA*00*" + code + "~", File.ReadAllText(output));
         }
 
         [Fact]

@@ -1323,7 +1323,7 @@ namespace QUATEZO.NET.EMDEON
 
                                 if (pa.testorProd)
                                 {
-                                    oitsreturn = oITS.PutFile(pa.username, pa.password, "AEV",
+                                    oitsreturn = oITS.PutFile(pa.username, pa.password, "ELR",
                                                               encodeStringAsBase64(pa.inputFilePath, logWrite));
                                     logWrite.WriteLine("STATUSCODE=" + oitsreturn.ErrorCode);
                                     if (oitsreturn.ErrorCode == 0)
@@ -1360,7 +1360,7 @@ namespace QUATEZO.NET.EMDEON
                                 {
                                     // Production branch: same upload and same decode of the reply
                                     // into returnURL.
-                                    oitsreturn_prod = oITS_Prod.PutFile(pa.username, pa.password, "AEV",
+                                    oitsreturn_prod = oITS_Prod.PutFile(pa.username, pa.password, "ELR",
                                                                       encodeStringAsBase64(pa.inputFilePath, logWrite));
                                     logWrite.WriteLine("STATUSCODE=" + oitsreturn_prod.ErrorCode);
 
