@@ -576,6 +576,9 @@ namespace GARVOVANMessages
 
         }
 
+        // Message types that "Download by ID" opens; any other type could be a program, so it is only saved.
+        static readonly string[] DocumentTypes = { "txt", "pdf", "rtf", "doc", "docx", "xls", "xlsx", "csv", "xml", "jpg", "jpeg", "png", "gif", "bmp", "tif", "tiff" };
+
         private static string MessageFileExtension(string messageType)
         {
             if (String.IsNullOrEmpty(messageType))
@@ -868,7 +871,14 @@ namespace GARVOVANMessages
                         msgType = resp.MessageType.ToLower();
                     }
 
-                    Process.Start(filewithextension);
+                    if (Array.IndexOf(DocumentTypes, msgType) >= 0)
+                    {
+                        Process.Start(filewithextension);
+                    }
+                    else
+                    {
+                        MessageBox.Show("Saved as " + filewithextension, "Not opened");
+                    }
 
 
                 }

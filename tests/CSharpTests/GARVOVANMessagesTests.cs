@@ -1,8 +1,10 @@
 // Tests of 006 GARVOVANMessages: its Main (DoWork) against the MessageUpdates service of the SOAP stand-in.
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Windows.Forms;
 using System.Xml.Linq;
 using Xunit;
 
@@ -31,6 +33,41 @@ namespace CSharpTests
             Assert.Equal("M-6", (string)message.Element("ID"));
             Assert.Equal(Path.GetFileName(file), (string)message.Element("File"));
             Assert.Equal("txt", (string)message.Element("MessageType"));
+        }
+
+        // "Download by ID" saves the message to a temp file and opens documents only. Opening fails under Mono (no
+        // file associations), so a document shows that error; another type is saved and shown as not opened.
+        [Theory]
+        [InlineData("letter.txt", "Error")]
+        [InlineData("setup.bat", "Not opened")]
+        public void DownloadByIdOpensDocumentsOnly(string name, string box)
+        {
+            string upload = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "garvovan-" + Path.GetRandomFileName())).FullName, name);
+            File.WriteAllText(upload, "echo Hello practice");
+            string url = "/URL=http://127.0.0.1:" + SoapStandInFixture.Port + "/MessageUpdates.asmx";
+            Run(new[] { "/client=C7", "/auth=secret", url, "/noflash", "/upload=" + upload, "/ID=" + name });
+
+            var shown = new List<string>();
+            using (var form = new global::GARVOVANMessages.GARVOVANMessages())
+            using (var answer = new Timer { Interval = 200 })
+            {
+                T Field<T>(string field) => (T)form.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+                Field<TextBox>("txtURL").Text = url.Substring("/URL=".Length);
+                Field<TextBox>("txtAuth").Text = "secret";
+                Field<TextBox>("txtClientCode").Text = "C7";
+                Field<TextBox>("txtID").Text = name;
+                answer.Tick += delegate
+                {
+                    foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f != form).ToList())
+                    {
+                        shown.Add(dialog.Text);
+                        dialog.Close();
+                    }
+                };
+                answer.Start();
+                form.GetType().GetMethod("btnDownload_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { null, EventArgs.Empty });
+            }
+            Assert.Equal(new[] { box }, shown);
         }
     }
 }
