@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Security;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
@@ -705,11 +706,11 @@ namespace GARVOVANMessages
                 sb.Append("<Message>");
 
                 sb.Append("<DateTime>" + DateTime.Now.ToShortDateString() + " " + DateTime.Now.ToShortTimeString() + "</DateTime>");
-                sb.Append("<ClientCode>" + ccN + "</ClientCode>");
-                sb.Append("<ID>" + resp.ID + "</ID>");
-                sb.Append("<Comments>" + resp.Comments + "</Comments>");
-                sb.Append("<MessageType>" + resp.MessageType + "</MessageType>");
-                sb.Append("<File>" + sFileNamePart + "</File>");
+                sb.Append("<ClientCode>" + SecurityElement.Escape(ccN) + "</ClientCode>");
+                sb.Append("<ID>" + SecurityElement.Escape(resp.ID) + "</ID>");
+                sb.Append("<Comments>" + SecurityElement.Escape(resp.Comments) + "</Comments>");
+                sb.Append("<MessageType>" + SecurityElement.Escape(resp.MessageType) + "</MessageType>");
+                sb.Append("<File>" + SecurityElement.Escape(sFileNamePart) + "</File>");
 
                 sb.Append("</Message>");
                 sb.Append(Environment.NewLine);

@@ -19,7 +19,7 @@ namespace CSharpTests
         public void UploadedFileIsRetrievedOnceIntoTheFolderAndTheResultXml()
         {
             string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "garvovan-" + Path.GetRandomFileName())).FullName;
-            string upload = Path.Combine(dir, "note.txt"), folder = Path.Combine(dir, "msgs"), xml = Path.Combine(dir, "all.xml");
+            string upload = Path.Combine(dir, "R&D note.txt"), folder = Path.Combine(dir, "msgs"), xml = Path.Combine(dir, "all.xml");
             File.WriteAllText(upload, "Hello practice");
             string[] common = { "/client=C6", "/auth=secret", "/URL=http://127.0.0.1:" + SoapStandInFixture.Port + "/MessageUpdates.asmx", "/noflash" };
             string[] retrieve = common.Concat(new[] { "/folder=" + folder, "/logfile=" + xml }).ToArray();
@@ -31,6 +31,7 @@ namespace CSharpTests
             Assert.Equal("Hello practice", File.ReadAllText(file));
             XElement message = Assert.Single(XDocument.Load(xml).Root.Elements("Message"));
             Assert.Equal("M-6", (string)message.Element("ID"));
+            Assert.Equal(upload, (string)message.Element("Comments"));
             Assert.Equal(Path.GetFileName(file), (string)message.Element("File"));
             Assert.Equal("txt", (string)message.Element("MessageType"));
         }
