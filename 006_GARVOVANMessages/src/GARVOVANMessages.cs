@@ -271,15 +271,18 @@ namespace GARVOVANMessages
                         FlashStatus(withFlash, false, fl,
                                  @"File message...", false);
 
-                        FileThisMessage(req,
+                        bool bFiled = FileThisMessage(req,
                                                resp,
                                                URL,
                                                ref TargetFolder,
                                                ref resFilenamePath);
 
-                        //  Mark message read
+                        //  Mark message read, once it is filed
                         //
-                        MarkMessageRead(req, URL);
+                        if (bFiled)
+                        {
+                            MarkMessageRead(req, URL);
+                        }
 
                         FlashStatus(withFlash, false, fl,
                                     @"Notify server...", false);
@@ -670,8 +673,13 @@ namespace GARVOVANMessages
                 //
 
 
-                string sFileNamePart = DateTime.Now.ToString("yyMMdd_hh-mm-ss-ff") + "." + MessageFileExtension(res.MessageType);
-                string sFileNamePath = Path.Combine(TargetFolder, sFileNamePart);
+                string sFileNamePart, sFileNamePath;
+                do // a name already taken (an earlier message in the same 1/100 s) waits for the next one
+                {
+                    sFileNamePart = DateTime.Now.ToString("yyMMdd_hh-mm-ss-ff") + "." + MessageFileExtension(res.MessageType);
+                    sFileNamePath = Path.Combine(TargetFolder, sFileNamePart);
+                }
+                while (File.Exists(sFileNamePath));
 
                 FileStream fileToSave = new FileStream(sFileNamePath, FileMode.OpenOrCreate);
                 fileToSave.Write(byteArray, 0, byteArray.Length);
@@ -734,7 +742,7 @@ namespace GARVOVANMessages
             }
 
 
-            return true;
+            return res != null;
         }
 
 
