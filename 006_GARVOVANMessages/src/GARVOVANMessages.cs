@@ -316,15 +316,15 @@ namespace GARVOVANMessages
                 else
                 {
                     txt = "\n\n" + receivedMessageCnt + " message" + s + " downloaded.\n\nFiled in " + resFilenamePath;
+                }
 
-                    FlashStatus(withFlash, false, fl,
-                                        txt,
-                                        blink);
+                FlashStatus(withFlash, false, fl,
+                                    txt,
+                                    blink);
 
-                    if (withFlash)
-                    {
-                        Thread.Sleep(1000);
-                    }
+                if (withFlash)
+                {
+                    Thread.Sleep(1000);
                 }
 
                 LogMessage("Retrieved " + receivedMessageCnt + ", filed in " + resFilenamePath);
@@ -639,7 +639,7 @@ namespace GARVOVANMessages
                     // Will do it in loose mode.
                     //
                     string content = res.Content;
-                    byte[] toEncodeAsBytes = System.Text.Encoding.ASCII.GetBytes(content);
+                    byte[] toEncodeAsBytes = System.Text.Encoding.UTF8.GetBytes(content);
                     string returnValue = System.Convert.ToBase64String(toEncodeAsBytes);
                     byteArray = System.Convert.FromBase64String(returnValue);
 
@@ -859,7 +859,7 @@ namespace GARVOVANMessages
                         // Will do it in loose mode.
                         //
                         string content = resp.Content;
-                        byte[] toEncodeAsBytes = System.Text.Encoding.ASCII.GetBytes(content);
+                        byte[] toEncodeAsBytes = System.Text.Encoding.UTF8.GetBytes(content);
                         string returnValue = System.Convert.ToBase64String(toEncodeAsBytes);
                         byteArray = System.Convert.FromBase64String(returnValue);
 
@@ -1000,7 +1000,7 @@ namespace GARVOVANMessages
 
         string Escaped(string txt)
         {
-            return txt.Replace("\"", "\\\"");
+            return txt.Replace("\\", "\\\\").Replace("\"", "\\\"");
         }
         string BuildParamsJsn()
         {
