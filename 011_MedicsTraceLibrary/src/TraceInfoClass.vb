@@ -131,10 +131,13 @@ Public Class TraceInfoClass
 
     ''' <summary>
     ''' A string counts as trace source text only when StringElementCount on ":" returns
-    ''' FORMAT_COUNT. TraceSourceFormatParse relies on this to read elements 0 and 1.
+    ''' FORMAT_COUNT and it ends in ": ", as the listener header "Billing Warning: 42 : " does, so
+    ''' plain text such as "Due at: 10:30" stays message text. TraceSourceFormatParse relies on this
+    ''' to read elements 0 and 1.
     ''' </summary>
     Public Shared Function IsTraceSourceFormat(ByVal FormattedTraceInfoString_IN As String) As Boolean
-        Return StringElementCount(FormattedTraceInfoString_IN, FORMAT_DELIMITER) = FORMAT_COUNT
+        Return StringElementCount(FormattedTraceInfoString_IN, FORMAT_DELIMITER) = FORMAT_COUNT _
+            AndAlso FormattedTraceInfoString_IN.EndsWith(FORMAT_DELIMITER & " ")
     End Function
     Public Shared Function IsCallstackFormat(ByVal CallstackString_IN As String) As Boolean
         Return CallstackString_IN.StartsWith(CALLSTACK_OPTION)
@@ -257,7 +260,7 @@ Public Class TraceInfoClass
 
     ''' <summary>
     ''' Splits the text before ":" on single spaces into source and level name. For "Billing
-    ''' Warning:42" this gives Source "Billing" and SourceLevel Warning, and "42" is passed to
+    ''' Warning: 42 : " this gives Source "Billing" and SourceLevel Warning, and " 42 " is passed to
     ''' StringToInteger for MessageID.
     ''' </summary>
     Public Sub TraceSourceFormatParse(ByVal FormattedTraceInfoString_IN As String)

@@ -3,8 +3,8 @@ Option Strict On
 
 ''' <summary>
 ''' Pairs application info with trace info and packs both into one string: the class header, then
-''' the application part, "é", and the trace part. Parse reads the same layout, so the order of
-''' parts must stay the same in both.
+''' the application part, MESSAGE_DELIMITER, and the trace part. Parse reads the same layout, so the
+''' order of parts must stay the same in both.
 ''' </summary>
 <CLSCompliant(True)> Public Class TraceMessageClass
 
@@ -132,7 +132,7 @@ Option Strict On
         TempStringArray(1) = TraceInfo.ToString()
 
         ' Join and re-return the result:
-        ToString = ClassName & Join(TempStringArray, "é")
+        ToString = ClassName & Join(TempStringArray, MESSAGE_DELIMITER)
     End Function
 
     ''' <summary>Parse and distribute the delimited string to its variable members</summary>
@@ -140,9 +140,7 @@ Option Strict On
         ' Strings without the header are ignored and leave the members unchanged.
         If (DelimitedString_IN.StartsWith(CLASS_NAME)) Then
             Dim TempStringArray() As String = _
-                Split(DelimitedString_IN.Substring(CLASS_NAME.Length), "é")
-            ' Text containing "é" within either part yields extra fields; only the first two are
-            ' read.
+                Split(DelimitedString_IN.Substring(CLASS_NAME.Length), MESSAGE_DELIMITER)
             Dim TempStringArrayMaxIndex As Integer = UBound(TempStringArray)
 
             If TempStringArrayMaxIndex >= 0 Then
@@ -154,7 +152,8 @@ Option Strict On
             Else
                 SetDefault(0)
             End If
-            ' A string with no "é" has no trace part, so the trace info is reset to its defaults.
+            ' A string with no MESSAGE_DELIMITER has no trace part, so the trace info is reset to its
+            ' defaults.
             If TempStringArrayMaxIndex >= 1 Then
                 If TraceInfo IsNot Nothing Then
                     TraceInfo.Parse(TempStringArray(1), TraceIndex.MessageHeader)

@@ -40,6 +40,24 @@ Public Class TraceLibraryTests
     End Sub
 
     <Fact>
+    Public Sub AccentedTextKeepsEveryField()
+        Dim marker As String = Guid.NewGuid.ToString("N")
+        Dim source As New TraceSourceClass(New ApplicationInfoClass With {.ClientUsername = "José"}, "VBTESTS", SourceLevels.All)
+        source.TraceEvent(TraceEventType.Warning, 5, "Noël " & marker)
+        Dim fields As String() = LogLines(marker).Single.Split(ControlChars.Tab)
+        Assert.Equal({"José", "Noël " & marker}, {fields(3), fields(8)})
+    End Sub
+
+    <Fact>
+    Public Sub PlainTextWithTwoColonsIsKept()
+        Dim marker As String = Guid.NewGuid.ToString("N")
+        Dim plain As New TraceSource("VBTESTS", SourceLevels.All)
+        plain.TraceEvent(TraceEventType.Warning, 6, "Due at: 10:30 " & marker)
+        Dim fields As String() = LogLines(marker).Single.Split(ControlChars.Tab)
+        Assert.Equal({"VBTESTS", "Warning", "6", "Due at: 10:30 " & marker}, fields.Skip(5).Take(4).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub ExcludedSourceIsDropped()
         Dim marker As String = Guid.NewGuid.ToString("N")
         Dim excluded As New TraceSourceClass(New ApplicationInfoClass, "VBTESTSEXCLUDED", SourceLevels.All)
