@@ -83,7 +83,7 @@ Public Class ProcessClass
                                                   CommandString_IN))
             ' Process.Start can return Nothing when no new process is started; the next line then
             ' throws and Start returns False.
-            InternalProcessM = Process.Start(CommandString_IN)
+            ProcessStart(New ProcessStartInfo(CommandString_IN))
             ' Without this the Process never raises Exited, and the Exited event here would not
             ' fire.
             InternalProcessM.EnableRaisingEvents = True
@@ -104,8 +104,8 @@ Public Class ProcessClass
                                     String.Format("Start '{0} {1}' - Starting", _
                                                   CommandString_IN, _
                                                   ArgumentsString_IN))
-            InternalProcessM = Process.Start(CommandString_IN, _
-                                             ArgumentsString_IN)
+            ProcessStart(New ProcessStartInfo(CommandString_IN, _
+                                              ArgumentsString_IN))
             InternalProcessM.EnableRaisingEvents = True
 
             TraceSourceG.TraceEvent(TraceEventType.Verbose, 20, "Success")
@@ -132,10 +132,11 @@ Public Class ProcessClass
 
             Password = StringToSecureString(PasswordString_IN)
 
-            InternalProcessM = Process.Start(CommandString_IN, _
-                                              UsernameString_IN, _
-                                              Password, _
-                                              DomainString_IN)
+            ProcessStart(New ProcessStartInfo(CommandString_IN) With { _
+                             .UserName = UsernameString_IN, _
+                             .Password = Password, _
+                             .Domain = DomainString_IN, _
+                             .UseShellExecute = False})
             InternalProcessM.EnableRaisingEvents = True
 
             TraceSourceG.TraceEvent(TraceEventType.Verbose, 30, "Success")
@@ -163,11 +164,11 @@ Public Class ProcessClass
 
             Password = StringToSecureString(PasswordString_IN)
 
-            InternalProcessM = Process.Start(CommandString_IN, _
-                                              ArgumentsString_IN, _
-                                              UsernameString_IN, _
-                                              Password, _
-                                              DomainString_IN)
+            ProcessStart(New ProcessStartInfo(CommandString_IN, ArgumentsString_IN) With { _
+                             .UserName = UsernameString_IN, _
+                             .Password = Password, _
+                             .Domain = DomainString_IN, _
+                             .UseShellExecute = False})
             InternalProcessM.EnableRaisingEvents = True
 
             TraceSourceG.TraceEvent(TraceEventType.Verbose, 40, "Success")
@@ -179,6 +180,33 @@ Public Class ProcessClass
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' Starts the process for the Start overloads and releases the one started before. While a
+    ''' client sinks OutputDataReceived or ErrorDataReceived, output is redirected (so not shell
+    ''' executed) and read into those events. The password, if any, is released once used.
+    ''' </summary>
+    Private Sub ProcessStart(ByVal StartInfo_IN As ProcessStartInfo)
+        Dim RedirectBoolean As Boolean = OutputDataReceivedEvent IsNot Nothing OrElse ErrorDataReceivedEvent IsNot Nothing
+        Dim StartedProcess As Process
+
+        If RedirectBoolean Then
+            StartInfo_IN.UseShellExecute = False
+            StartInfo_IN.RedirectStandardOutput = True
+            StartInfo_IN.RedirectStandardError = True
+        End If
+        Try
+            StartedProcess = Process.Start(StartInfo_IN)
+        Finally
+            If StartInfo_IN.Password IsNot Nothing Then StartInfo_IN.Password.Dispose()
+        End Try
+        If InternalProcessM IsNot Nothing Then InternalProcessM.Dispose()
+        InternalProcessM = StartedProcess
+        If RedirectBoolean Then
+            InternalProcessM.BeginOutputReadLine()
+            InternalProcessM.BeginErrorReadLine()
+        End If
+    End Sub
 
 #End Region
 

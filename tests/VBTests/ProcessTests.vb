@@ -30,6 +30,21 @@ Public Class ProcessTests
         Assert.False(Watched.Start("/no/such/program"))
     End Sub
 
+    Private WithEvents Talking As ProcessClass
+    Private ReceivedLines As New Concurrent.ConcurrentQueue(Of String)
+
+    Private Sub Talking_DataReceived(ByVal line As String) Handles Talking.OutputDataReceived, Talking.ErrorDataReceived
+        If line IsNot Nothing Then ReceivedLines.Enqueue(line)
+    End Sub
+
+    <Fact>
+    Public Sub SunkClientReceivesOutputAndErrorLines()
+        Talking = New ProcessClass
+        Assert.True(Talking.Start("sh", "-c ""echo out; echo err 1>&2"""))
+        Talking.WaitForExit()
+        Assert.Equal({"err", "out"}, ReceivedLines.OrderBy(Function(l) l).ToArray)
+    End Sub
+
     <Fact>
     Public Sub SpecialFolderAnswersDefinedValuesOnly()
         Dim folders As New SpecialFoldersClass
