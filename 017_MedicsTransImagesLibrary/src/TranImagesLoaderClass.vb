@@ -338,18 +338,20 @@ Imports MedicsCommonLibrary.CommonCodeClass
             'show the progress bar
             ProgressForm1.Show()
 
-            'loop though the list
-            For Index = 1 To FileDownloadList.Count
+            Try
+                'loop though the list
+                For Index = 1 To FileDownloadList.Count
 
-                'update the progress
-                ProgressForm1.ProgressPercent = CInt((Index / FileDownloadList.Count) * 100)
-                'do the download
-                DownloadImage(FileDownloadList(Index - 1))
+                    'update the progress
+                    ProgressForm1.ProgressPercent = CInt((Index / FileDownloadList.Count) * 100)
+                    'do the download
+                    DownloadImage(FileDownloadList(Index - 1))
 
-            Next
-
-            'close the progress form
-            ProgressForm1.Close()
+                Next
+            Finally
+                'close the progress form, also when a download throws
+                ProgressForm1.Close()
+            End Try
 
         End If
 
