@@ -55,7 +55,7 @@ namespace ImageToPdf
         /// <param name="imgfile">name of file to load</param>
         public void GetTiffImages(string imgfile)
         {
-            Image bmp = Image.FromFile(imgfile);
+            using Image bmp = Image.FromFile(imgfile);
             pgCount = bmp.GetFrameCount(FrameDimension.Page);
             // One slot per page. The counter i runs on across every frame dimension, so entries
             // follow the dimension list, then frame order.
@@ -80,6 +80,7 @@ namespace ImageToPdf
                     // this stream stays undisposed.
                     MemoryStream ms = new MemoryStream();
                     b.Save(ms, imgfmt);
+                    b.Dispose();
                     tiffimages[i] = Image.FromStream(ms);
                     i++;
                 }
@@ -113,7 +114,8 @@ namespace ImageToPdf
             // A missing file returns false and leaves outputs as it was.
             if (System.IO.File.Exists(img))
             {
-                Image b = Image.FromFile(img);
+                // Image.FromFile keeps the source file locked until the image is disposed.
+                using Image b = Image.FromFile(img);
 
                 pgCount = b.GetFrameCount(FrameDimension.Page);
                 Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);//default to a4 normal portrait
@@ -124,27 +126,26 @@ namespace ImageToPdf
                 try
                 {
                     string lastpath = new System.IO.FileInfo(img).DirectoryName;
-                    // Replace strips every occurrence of the extension text, so "a.tif.tif" gives
-                    // "a".
-                    string lastfile = new System.IO.FileInfo(img).Name.Replace(new System.IO.FileInfo(img).Extension, "");
+                    string lastfile = System.IO.Path.GetFileNameWithoutExtension(img);
                     int pgs = b.GetFrameCount(FrameDimension.Page);
                     // A single frame is read straight from the file by GenerateImagePdf, keeping
                     // its original encoding.
                     if (pgs <= 1)
                     {
                         string filepath = lastpath + "\\" + lastfile + ".pdf";
-                        GenerateImagePdf(img, filepath);
+                        if (!GenerateImagePdf(img, filepath))
+                            return false;
                         // Each output path is followed by "|". Callers split on it and skip the
                         // empty piece after the last path.
                         outputs = filepath + "|";
                         return true;
                     }
-                    // With no split, a multi-frame file always goes to local.pdf in the source
-                    // folder, whatever the source is called.
+                    // With no split, a multi-frame file goes to one PDF named after it.
                     if (SplitNumPages <= 0)
                     {
-                        string path = lastpath + "\\local.pdf";
-                        GenerateTiffPdf(img, path);
+                        string path = lastpath + "\\" + lastfile + ".pdf";
+                        if (!GenerateTiffPdf(img, path))
+                            return false;
 
                         outputs = path + "|";
                         return true;
@@ -203,6 +204,7 @@ namespace ImageToPdf
                             b2.SelectActiveFrame(new FrameDimension(gd), j);
                             MemoryStream ms = new MemoryStream();
                             b2.Save(ms, imgfmt);
+                            b2.Dispose();
                             Image img2 = Image.FromStream(ms);
                             iTextSharp.text.Image i = GetInstance(img2, imgfmt);
                             // Pages here are always A4 portrait, so only the RotateToFit half of
@@ -222,9 +224,7 @@ namespace ImageToPdf
                                         // An absolute position at the page corner ignores the 25.4
                                         // point margins given to the document.
                                         i.SetAbsolutePosition(0, 0);
-                                        // The fit box is A4 with its sides swapped, 842 by 595
-                                        // points.
-                                        i.ScaleToFit(document.PageSize.Height, document.PageSize.Width);
+                                        i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
                                     }
                                     else
                                     {
@@ -275,8 +275,6 @@ namespace ImageToPdf
                     }
 
                     document.Close();
-                    // Image.FromFile keeps the source file locked until the image is disposed.
-                    b.Dispose();
 
                 }
                 catch (System.IO.IOException)
@@ -302,9 +300,9 @@ namespace ImageToPdf
         /// </summary>
         /// <param name="img"> full image file </param>
         /// <param name="filename"> full path and file name</param>
-        private void GenerateImagePdf(string img, string filename)
+        private bool GenerateImagePdf(string img, string filename)
         {
-            Image b = Image.FromFile(img);
+            using Image b = Image.FromFile(img);
             Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);
             using System.IO.FileStream stream = new System.IO.FileStream(filename, System.IO.FileMode.Create);
             PdfWriter.GetInstance(document, stream);
@@ -317,10 +315,10 @@ namespace ImageToPdf
                     if (RotateToFit)
                     {
                         // Here the placed image is rotated by iTextSharp and the pixels are left
-                        // as they are, unlike the multi-frame path.
+                        // as they are, unlike the multi-frame path. ScaleToFit fits the rotated box.
                         i.RotationDegrees = 90;
                         i.SetAbsolutePosition(0, 0);
-                        i.ScaleToFit(document.PageSize.Height, document.PageSize.Width);
+                        i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
                     }
                     else
                     {
@@ -334,7 +332,7 @@ namespace ImageToPdf
                      System.Windows.Forms.MessageBox.Show(ex.Message, "Error");
                     // Closing on failure finishes the file before returning.
                     document.Close();
-                    return;
+                    return false;
                 }
 
             }
@@ -349,13 +347,13 @@ namespace ImageToPdf
                 {
                     System.Windows.Forms.MessageBox.Show(ex.Message, "Error");
                     document.Close();
-                    return;
+                    return false;
                 }
 
             }
             document.Add(i);
             document.Close();
-            b.Dispose();
+            return true;
         }
 
         /// <summary>
@@ -363,10 +361,10 @@ namespace ImageToPdf
         /// </summary>
         /// <param name="img"> full tiff image file </param>
         /// <param name="file">full path and file name</param>
-        private void GenerateTiffPdf(string img, string file)
+        private bool GenerateTiffPdf(string img, string file)
         {
             // Writes every frame into one document, one frame per page.
-            Image b = Image.FromFile(img);
+            using Image b = Image.FromFile(img);
             Document document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);
 
             using System.IO.FileStream stream = new System.IO.FileStream(file, System.IO.FileMode.Create);
@@ -385,6 +383,7 @@ namespace ImageToPdf
                     b2.SelectActiveFrame(new FrameDimension(gd), j);
                     MemoryStream ms = new MemoryStream();
                     b2.Save(ms, imgfmt);
+                    b2.Dispose();
                     Image img2 = Image.FromStream(ms);
                     iTextSharp.text.Image i = GetInstance(img2, imgfmt);
                     // Unlike the split path, any landscape frame is turned, 90 degrees with
@@ -398,7 +397,7 @@ namespace ImageToPdf
                                 img2.RotateFlip(RotateFlipType.Rotate90FlipNone);
                                 i = GetInstance(img2, imgfmt);
                                 i.SetAbsolutePosition(0, 0);
-                                i.ScaleToFit(document.PageSize.Height, document.PageSize.Width);
+                                i.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
                             }
                             else
                             {
@@ -413,7 +412,7 @@ namespace ImageToPdf
                         {
                             System.Windows.Forms.MessageBox.Show(ex.Message, "Error");
                             document.Close();
-                            return;
+                            return false;
                         }
                         
 
@@ -429,7 +428,7 @@ namespace ImageToPdf
                         {
                             System.Windows.Forms.MessageBox.Show(ex.Message, "Error");
                             document.Close();
-                            return;
+                            return false;
                         }
 
 
@@ -442,7 +441,7 @@ namespace ImageToPdf
 
             }
             document.Close();
-            b.Dispose();
+            return true;
         }
         #endregion
 

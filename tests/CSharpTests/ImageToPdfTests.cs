@@ -35,22 +35,28 @@ namespace CSharpTests
             Directory.Delete(root, true);
         }
 
-        [Fact]
-        public void Convert_SingleJpeg_WritesOneA4Page()
+        [Theory]
+        [InlineData("scan.jpg")]
+        [InlineData("scan")]
+        public void Convert_SingleJpeg_WritesOneA4Page(string name)
         {
-            string jpg = Path.Combine(dir, "scan.jpg");
+            string jpg = Path.Combine(dir, name);
             new Bitmap(300, 400).Save(jpg, ImageFormat.Jpeg);
             Assert.Equal(new[] { 1 }, Convert(new ConversionUtils(), jpg, "scan.pdf"));
         }
 
         [Fact]
-        public void LoadAndConvert_MultiPageTiff_WritesAllPagesToLocalPdf()
+        public void LoadAndConvert_MultiPageTiffs_WriteAllPagesToAPdfNamedAfterEach()
         {
             string tif = WriteTiff(Path.Combine(dir, "fax.tif"), 3);
             ConversionUtils utils = new ConversionUtils();
             utils.LoadImageFile(tif);
             Assert.Equal(3, utils.tiffimages.Length);
-            Assert.Equal(new[] { 3 }, Convert(utils, tif, "local.pdf"));
+            Assert.Equal(new[] { 3 }, Convert(utils, tif, "fax.pdf"));
+            Assert.Equal(new[] { 2 }, Convert(utils, WriteTiff(Path.Combine(dir, "memo.tif"), 2), "memo.pdf"));
+            PdfReader reader = new PdfReader(dir + "\\fax.pdf");
+            Assert.Equal(3, reader.NumberOfPages);
+            reader.Close();
         }
 
         [Fact]
@@ -63,7 +69,7 @@ namespace CSharpTests
 
         [Theory]
         [InlineData(1, 0, new[] { "fax.pdf" })]
-        [InlineData(3, 0, new[] { "local.pdf" })]
+        [InlineData(3, 0, new[] { "fax.pdf" })]
         [InlineData(3, 2, new[] { "fax_1.pdf", "fax_2.pdf" })]
         public void Convert_Again_RewritesWholeFiles(int pages, int split, string[] expected)
         {
@@ -78,7 +84,7 @@ namespace CSharpTests
         {
             ConversionUtils utils = new ConversionUtils();
             utils.LoadImageFile(WriteTiff(Path.Combine(dir, "fax.tif"), 3));
-            Convert(utils, WriteTiff(Path.Combine(dir, "big.tif"), 5), "local.pdf");
+            Convert(utils, WriteTiff(Path.Combine(dir, "big.tif"), 5), "big.pdf");
             using (Form form = (Form)Activator.CreateInstance(typeof(ConversionUtils).Assembly.GetType("ImageToPdf.frmMain"), utils))
             {
                 form.Show();
@@ -98,15 +104,34 @@ namespace CSharpTests
             new Bitmap(400, 300).Save(png, ImageFormat.Png);
             ConversionUtils utils = new ConversionUtils { RotateToFit = rotateToFit };
             Assert.Equal(new[] { 1 }, Convert(utils, png, "wide.pdf"));
-            PdfReader reader = new PdfReader(dir + "\\wide.pdf"); // as Convert names it
-            // The image's placement "a b c d e f cm": its box must lie on the page, taller than wide.
-            Match m = Regex.Match(Encoding.ASCII.GetString(reader.GetPageContent(1)), @"(\S+) (\S+) (\S+) (\S+) (\S+) (\S+) cm");
+            AssertTurnedToPageWidth("wide.pdf", 1);
+        }
+
+        [Theory]
+        [InlineData(0, "fax.pdf")]
+        [InlineData(2, "fax_1.pdf")]
+        public void Convert_LandscapeTiffPage_IsTurnedToThePageWidth(int split, string pdf)
+        {
+            ConversionUtils utils = new ConversionUtils { SplitNumPages = split };
+            Assert.Equal(new[] { 2 }, Convert(utils, WriteTiff(Path.Combine(dir, "fax.tif"), 2), pdf));
+            AssertTurnedToPageWidth(pdf, 2);
+        }
+
+        /// <summary>
+        /// Reads the image's placement "a b c d e f cm" on the page: its box must lie on the page,
+        /// taller than wide, as wide as the page.
+        /// </summary>
+        void AssertTurnedToPageWidth(string pdf, int page)
+        {
+            PdfReader reader = new PdfReader(dir + "\\" + pdf); // as Convert names it
+            Match m = Regex.Match(Encoding.ASCII.GetString(reader.GetPageContent(page)), @"(\S+) (\S+) (\S+) (\S+) (\S+) (\S+) cm");
             float[] v = Enumerable.Range(1, 6).Select(k => float.Parse(m.Groups[k].Value, CultureInfo.InvariantCulture)).ToArray();
             reader.Close();
             float left = v[4] + Math.Min(0, v[0]) + Math.Min(0, v[2]), right = v[4] + Math.Max(0, v[0]) + Math.Max(0, v[2]);
             float bottom = v[5] + Math.Min(0, v[1]) + Math.Min(0, v[3]), top = v[5] + Math.Max(0, v[1]) + Math.Max(0, v[3]);
             Assert.True(left > -1 && right < 596 && bottom > -1 && top < 843, string.Join(" ", v));
             Assert.True(top - bottom > right - left, string.Join(" ", v));
+            Assert.Equal(595, right - left, 0);
         }
 
         /// <summary>
