@@ -548,12 +548,13 @@ namespace RefundCheckUI {
 
 		/// <summary>
 		/// Returning false cancels the cell validation and keeps the user in the cell. Other
-		/// columns and the header row (row -1) always pass.
+		/// columns, the header row (row -1) and, in reprint mode, the refund code column always
+		/// pass: there only the Reprint box selects a check.
 		/// </summary>
 		bool ValidateRefundCode ( int row, int column, string value) {
 			if ( row >= 0 ) {
 				// RefundCode column
-				if ( column == this.RefundCode.Index ) {
+				if ( column == this.RefundCode.Index && !this.ReprintMode ) {
 					DataGridViewComboBoxCell cell = 
 						this.dataGridView1.Rows[row].Cells[column] as DataGridViewComboBoxCell;
 					RefundRecord record = cell.OwningRow.DataBoundItem as RefundRecord;

@@ -40,8 +40,7 @@ namespace RefundCheckUI
         #region ICloneable Members
 
         /// <summary>
-        /// Builds a new instance so the copy starts with defaults, then overwrites most fields;
-        /// IncludeNegChargeBal is not copied and keeps its default of true.
+        /// Builds a new instance so the copy starts with defaults, then overwrites the fields.
         /// </summary>
         public object Clone()
         {
@@ -53,6 +52,7 @@ namespace RefundCheckUI
             opt.DateTo = DateTo;
             opt.IncludeAcctBalance = IncludeAcctBalance;
             opt.IsByDos = IsByDos;
+            opt.IncludeNegChargeBal = IncludeNegChargeBal;
             // A null or empty Accounts is not copied, so the clone keeps its own null; an empty
             // OptionName leaves the clone named "default".
             if (!string.IsNullOrEmpty(Accounts)) {

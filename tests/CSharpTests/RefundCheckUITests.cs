@@ -21,12 +21,10 @@ namespace CSharpTests
         }
 
         /// <summary>
-        /// As a host does it: connect, then Apply numbers the checks from 1001 and Post &amp; Print, answering Yes and
-        /// the print dialog's OK, posts each check and prints it on its own page (each printed page is recorded).
-        /// Needs a printer (the PDF printer of cups-pdf).
+        /// As a host does it: connects to a new database holding account 1234, refund code RP and check form CHK,
+        /// read in local mode. Returns the settings, to be reloaded afterwards.
         /// </summary>
-        [Fact]
-        public void PostAndPrintPostsAndPrintsEachNumberedCheck()
+        static ApplicationSettingsBase Practice()
         {
             RefundUIArgument argument = new RefundUIArgument
             {
@@ -53,11 +51,28 @@ namespace CSharpTests
             ApplicationSettingsBase settings = (ApplicationSettingsBase)typeof(RefundPrintForm).Assembly
                 .GetType("RefundCheckUI.Properties.Settings").GetProperty("Default").GetValue(null);
             settings["UseLocalMode"] = true;
-            List<RefundRecord> records = new[] { 25.00m, 40.00m }.Select((amount, i) => new RefundRecord
+            return settings;
+        }
+
+        static List<RefundRecord> Checks()
+        {
+            return new[] { 25.00m, 40.00m }.Select((amount, i) => new RefundRecord
             {
                 Entity = 1, Account = 1234, PayTo = new PayToInfo { Code = "P" }, RefundDate = DateTime.Today,
                 Allocation = { new RefundAllocation { ChargeLink = 501 + i, Amount = amount } }
             }).ToList();
+        }
+
+        /// <summary>
+        /// Apply numbers the checks from 1001 and Post &amp; Print, answering Yes and the print dialog's OK, posts
+        /// each check and prints it on its own page (each printed page is recorded). Needs a printer (the PDF
+        /// printer of cups-pdf).
+        /// </summary>
+        [Fact]
+        public void PostAndPrintPostsAndPrintsEachNumberedCheck()
+        {
+            ApplicationSettingsBase settings = Practice();
+            List<RefundRecord> records = Checks();
 
             using (RefundPrintForm form = new RefundPrintForm(records, false))
             {
@@ -84,6 +99,39 @@ namespace CSharpTests
             Assert.Equal(new ulong[] { 1001, 1002 }, records.Select(r => r.CheckNumber));
             Assert.All(records, r => Assert.NotEqual(0, r.RefundNumber));
             Assert.All(records, r => Assert.Equal(DateTime.Today, r.PrintedDate));
+        }
+
+        /// <summary>
+        /// In reprint mode only a ticked Reprint box selects a check: clicking into a row's code cell and leaving it
+        /// does not.
+        /// </summary>
+        [Fact]
+        public void ReprintSelectsOnlyTickedChecks()
+        {
+            ApplicationSettingsBase settings = Practice();
+            List<RefundRecord> records = Checks();
+            records[1].IsSelectedToPrint = true; // its Reprint box ticked
+            using (RefundPrintForm form = new RefundPrintForm(records, true))
+            {
+                form.Shown += delegate
+                {
+                    DataGridView grid = Item<DataGridView>(form, "dataGridView1");
+                    grid.CurrentCell = grid.Rows[0].Cells["RefundCode"];
+                    grid.BeginEdit(true);
+                    grid.CurrentCell = grid.Rows[1].Cells["RefundCode"];
+                    form.Close();
+                };
+                form.ShowDialog();
+            }
+            settings.Reload();
+            Assert.Equal(new[] { false, true }, records.Select(r => r.IsSelectedToPrint));
+        }
+
+        [Fact]
+        public void CloneKeepsTheNegativeChargeBalanceOption()
+        {
+            RefundSearchOptions options = new RefundSearchOptions { IncludeNegChargeBal = false };
+            Assert.False(((RefundSearchOptions)options.Clone()).IncludeNegChargeBal);
         }
     }
 }
