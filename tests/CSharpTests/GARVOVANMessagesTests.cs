@@ -59,7 +59,7 @@ namespace CSharpTests
                 Field<TextBox>("txtID").Text = name;
                 answer.Tick += delegate
                 {
-                    foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f != form).ToList())
+                    foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f != form && !f.InvokeRequired).ToList())
                     {
                         shown.Add(dialog.Text);
                         dialog.Close();

@@ -84,7 +84,7 @@ namespace CSharpTests
                     {
                         answer.Tick += delegate
                         {
-                            foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f != form).ToList())
+                            foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f != form && !f.InvokeRequired).ToList())
                                 dialog.AcceptButton.PerformClick();
                         };
                         answer.Start();
