@@ -59,10 +59,8 @@ namespace Quatezo.CreditCardProcess
         {
             if (obj != null)
             {
-                // BinarySearch only works on a list that is sorted by the same comparer. With
-                // PaymentGatewaySelection.CompareTo returning only 0 or 1, a match may be missed
-                // unless it happens to be reached.
-                int index = _dataList.BinarySearch(obj);
+                // The list keeps its load order and is not sorted, so each item is compared in turn.
+                int index = _dataList.FindIndex(delegate(T item) { return Comparer<T>.Default.Compare(item, obj) == 0; });
                 if (index >= 0)
                 {
                     _selectedItem = index;

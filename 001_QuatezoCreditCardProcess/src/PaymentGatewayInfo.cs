@@ -107,7 +107,7 @@ namespace Quatezo.CreditCardProcess {
         private MerchantData _origData;
 
         /// <summary>
-        /// An empty record id marks a record that has never been saved. It decides between INSERT
+        /// An empty record id marks a record that is not saved or was deleted. It decides between INSERT
         /// and UPDATE and blocks deletion.
         /// </summary>
         private string _recordId = string.Empty;
@@ -251,6 +251,7 @@ namespace Quatezo.CreditCardProcess {
         /// as false until a field changes.
         /// </summary>
         private void Initialize() {
+            _recordId = string.Empty;
             _data = new MerchantData ();
             _origData = (MerchantData)_data.Clone();
         }
@@ -480,7 +481,7 @@ namespace Quatezo.CreditCardProcess {
         /// Check if it's a new record or an existing record
         /// </summary>
         public Boolean IsNew() {
-            // True until a load reads an ID or a save succeeds.
+            // True until a load reads an ID or a save succeeds, and again after a delete.
             return string.IsNullOrEmpty(_recordId);
         }
 
@@ -699,7 +700,7 @@ namespace Quatezo.CreditCardProcess {
                 using (CacheConnection connection = database.GetConnection()) {
                     using (CacheCommand command = connection.CreateCommand()) {
                         StringBuilder sbsql = new StringBuilder();
-                        sbsql.AppendFormat("DELETE * FROM {0} WHERE ID = ?", _tableName);
+                        sbsql.AppendFormat("DELETE FROM {0} WHERE ID = ?", _tableName);
                         command.CommandText = sbsql.ToString();
                         command.CommandType = CommandType.Text;
                         // The record id is the only parameter and fills the single placeholder.
@@ -730,8 +731,8 @@ namespace Quatezo.CreditCardProcess {
                 throw new InvalidRecordException(msg);
             }
             if (result) {
-                // After a successful delete, the object goes back to an empty record with a fresh
-                // snapshot. The record id is left as it was.
+                // After a successful delete, the object goes back to an empty, new record with a
+                // fresh snapshot.
                 Initialize();
             }
             return result;
@@ -762,12 +763,8 @@ namespace Quatezo.CreditCardProcess {
                 throw new ArgumentException();
             }
             PaymentGatewayInfo pginfo = (PaymentGatewayInfo) obj;
-            if (!string.IsNullOrEmpty(MerchantCode) && !string.IsNullOrEmpty(pginfo.MerchantCode)) {
-                // Returns 0 when both codes are present and equal, and 1 otherwise.
-                return Convert.ToInt32 (!MerchantCode.Equals(pginfo.MerchantCode));
-            }
-            // If either code is null or empty, the result is 1.
-            return 1;
+            // Codes are ordered ordinally; a null code comes before any other.
+            return string.CompareOrdinal(MerchantCode, pginfo.MerchantCode);
         }
 
         #endregion

@@ -145,11 +145,11 @@ namespace Quatezo.CreditCardProcess
                 throw new InvalidRecordException("Merchant table names are not specified");
             }
             string result = string.Empty;
-            // Both lists are cleared and IsLoaded is set before loading starts, so after a failure
-            // the lists may be partly filled and IsLoaded is still true.
+            // Both lists are cleared before loading starts, so after a failure the lists may be
+            // partly filled; IsLoaded is true only after a load without errors.
             _gatewayList.DataSource.Clear();
             _gatewaySelectionList.DataSource.Clear();
-            _isLoaded = true;
+            _isLoaded = false;
             try
             {
                 if (_useComm)
@@ -226,9 +226,8 @@ namespace Quatezo.CreditCardProcess
                         {
                             conn.Open();
 
-                            // Both readers loop over every row, so any limit that SingleRow places
-                            // on the provider's results decides how many records are loaded.
-                            using (CacheDataReader cdr1 = cmd1.ExecuteReader(CommandBehavior.SingleRow))
+                            // Both readers loop over every row, so every record is loaded.
+                            using (CacheDataReader cdr1 = cmd1.ExecuteReader(CommandBehavior.Default))
                             {
                                 while (cdr1.Read())
                                 {
@@ -242,7 +241,7 @@ namespace Quatezo.CreditCardProcess
                                 }
                                 cdr1.Close();
                             }
-                            using (CacheDataReader cdr2 = cmd2.ExecuteReader(CommandBehavior.SingleRow))
+                            using (CacheDataReader cdr2 = cmd2.ExecuteReader(CommandBehavior.Default))
                             {
                                 while (cdr2.Read())
                                 {
@@ -274,6 +273,7 @@ namespace Quatezo.CreditCardProcess
             {
                 throw;
             }
+            _isLoaded = result.Length == 0;
             if (result.Length > 0)
             {
                 throw new InvalidRecordException(result);

@@ -606,9 +606,8 @@ namespace Quatezo.CreditCardProcess
         #region IComparable Members
 
         /// <summary>
-        /// This returns 0 when the merchant code, entity, system id and user name all match, and 1
-        /// otherwise. It never returns a negative value, so it gives no ordering and only tells
-        /// matches apart. InternalId is not compared.
+        /// This returns 0 when the merchant code, entity, system id and user name all match, and
+        /// otherwise orders by them in that sequence. InternalId is not compared.
         /// </summary>
         public int CompareTo(Object obj)
         {
@@ -618,7 +617,12 @@ namespace Quatezo.CreditCardProcess
                 throw new ArgumentException();
             }
             PaymentGatewaySelection temp = (PaymentGatewaySelection)obj;
-            return Convert.ToInt32(!(MerchantCode.Equals(temp.MerchantCode) && Entity.Equals(temp.Entity) && SystemId.Equals(temp.SystemId) && UserName.Equals(temp.UserName)));
+            int order = string.CompareOrdinal(MerchantCode, temp.MerchantCode);
+            if (order == 0)
+                order = Entity.CompareTo(temp.Entity);
+            if (order == 0)
+                order = string.CompareOrdinal(SystemId, temp.SystemId);
+            return order != 0 ? order : string.CompareOrdinal(UserName, temp.UserName);
 
         }
 

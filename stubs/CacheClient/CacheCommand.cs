@@ -1,5 +1,5 @@
 // Stand-in for InterSystems.Data.CacheClient's command, parameters, reader and adapter: runs the caller's SQL on
-// SQLite (Caché's %ID and "DELETE * FROM" read as ID and "DELETE FROM", ? bound by position) and runs the
+// SQLite (Caché's %ID read as ID, ? bound by position, a reader's CommandBehavior kept) and runs the
 // MedicsElite stored procedures from MedicsEliteSchema with named parameters; a procedure's last SELECT fills the
 // output parameters of the same name.
 using System;
@@ -197,7 +197,7 @@ namespace InterSystems.Data.CacheClient
 
         public CacheDataReader ExecuteReader(CommandBehavior behavior)
         {
-            return new CacheDataReader(OpenReader());
+            return new CacheDataReader(OpenReader(behavior));
         }
 
         IDataReader IDbCommand.ExecuteReader()
@@ -207,13 +207,13 @@ namespace InterSystems.Data.CacheClient
 
         IDataReader IDbCommand.ExecuteReader(CommandBehavior behavior)
         {
-            return OpenReader();
+            return OpenReader(behavior);
         }
 
-        internal SqliteDataReader OpenReader()
+        internal SqliteDataReader OpenReader(CommandBehavior behavior = CommandBehavior.Default)
         {
             SqliteCommand command = Build();
-            return Run(() => command.ExecuteReader(CommandBehavior.Default));
+            return Run(() => command.ExecuteReader(behavior));
         }
 
         private static T Run<T>(Func<T> action)
@@ -255,11 +255,11 @@ namespace InterSystems.Data.CacheClient
             return command;
         }
 
-        /// <summary>Caché SQL to SQLite: %ID is the row id column ID, "DELETE * FROM" is "DELETE FROM", and each ?
-        /// outside a string literal becomes @p0, @p1, ... in order.</summary>
+        /// <summary>Caché SQL to SQLite: %ID is the row id column ID, and each ? outside a string literal becomes
+        /// @p0, @p1, ... in order.</summary>
         private static string ToSqlite(string sql)
         {
-            sql = sql.Replace("%ID", "ID").Replace("DELETE * FROM", "DELETE FROM");
+            sql = sql.Replace("%ID", "ID");
             StringBuilder text = new StringBuilder();
             bool quoted = false;
             int index = 0;

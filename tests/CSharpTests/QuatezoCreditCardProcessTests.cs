@@ -237,6 +237,34 @@ namespace CSharpTests
             SaveLoadAndDeleteMerchantRecords(new PaymentGatewayManager(_db, "MedicsElite.PaymentGateway", "MedicsElite.PaymentGatewaySelection"), _db);
         }
 
+        [Fact]
+        public void EveryMerchantAndRuleIsLoadedFoundAndSorted()
+        {
+            PaymentGatewayManager manager = new PaymentGatewayManager(_db, "MedicsElite.PaymentGateway", "MedicsElite.PaymentGatewaySelection");
+            foreach (string code in new[] { "M3", "M1", "M2" })
+            {
+                PaymentGatewayInfo merchant = manager.CreateNewGatewayInfo();
+                merchant.MerchantCode = merchant.MerchantId = merchant.RegKey = code;
+                Assert.True(merchant.SaveRecord(_db));
+                PaymentGatewaySelection rule = manager.CreateNewGatewaySelection();
+                rule.MerchantCode = code;
+                rule.UserName = "user" + code;
+                Assert.True(rule.SaveRecord(_db));
+            }
+            manager.LoadRecord();
+            Assert.Equal(3, manager.GatewayList.DataSource.Count);
+            Assert.Equal(3, manager.GatwaySelectionList.DataSource.Count);
+            PaymentGatewayInfo wanted = manager.CreateNewGatewayInfo();
+            wanted.MerchantCode = "M2";
+            Assert.True(manager.GatewayList.SelectObject(wanted));
+            Assert.Equal(2, manager.GatewayList.SelectedIndex);
+            wanted.MerchantCode = "M3";
+            Assert.True(manager.GatewayList.SelectObject(wanted));
+            Assert.Equal(0, manager.GatewayList.SelectedIndex);
+            manager.GatewayList.DataSource.Sort();
+            Assert.Equal("M1 - M1,M2 - M2,M3 - M3", string.Join(",", manager.GatewayList.DataSource));
+        }
+
         internal static void SaveLoadAndDeleteMerchantRecords(PaymentGatewayManager manager, Database db)
         {
             PaymentGatewayInfo merchant = manager.CreateNewGatewayInfo();
