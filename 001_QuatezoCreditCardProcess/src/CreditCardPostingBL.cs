@@ -484,6 +484,10 @@ namespace Quatezo.CreditCardProcess
 						this.PostErrorMsgObject = ex;
 						status = ProcessStatus.QueueFailed;
 					}
+					finally
+					{
+						dApp.Dispose();
+					}
 				}
 			}
 			catch (System.DllNotFoundException dllex)
@@ -544,6 +548,10 @@ namespace Quatezo.CreditCardProcess
 						this.ErrorMessage = ex.Message;
 						status = ProcessStatus.QueueFailed;
 					}
+					finally
+					{
+						dApp.Dispose();
+					}
 				}
 			}
 			catch (System.DllNotFoundException dllex)
@@ -571,48 +579,50 @@ namespace Quatezo.CreditCardProcess
 		{
 			// The machine-scoped store for this assembly is shared by all users on the computer.
 			System.Xml.Serialization.XmlSerializer s = new XmlSerializer(typeof(CreditCardPostingBL));
-			IsolatedStorageFile isoFile = IsolatedStorageFile.GetMachineStoreForAssembly();
-
-			try
+			// The store is closed when the block ends, even when opening the stream throws.
+			using (IsolatedStorageFile isoFile = IsolatedStorageFile.GetMachineStoreForAssembly())
 			{
-				// A failure to create the folder is only traced. If the folder does not exist,
-				// opening the stream below throws.
-				isoFile.CreateDirectory("Quatezo");
-			}
-			catch (IsolatedStorageException isoex)
-			{
-				System.Diagnostics.Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + isoex.Message);
-			}
-			catch (Exception ex)
-			{
-				System.Diagnostics.Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + ex.Message);
-			}
-		
-			StringBuilder fileName = new StringBuilder();
-			// The file is named after the current time as a Windows file time, in 100-nanosecond
-			// ticks since 1601, for example 130000000000000000.cdt. CreateNew throws if a file
-			// with that name already exists.
-			fileName.AppendFormat (@"Quatezo\{0}.cdt", DateTime.Now.ToFileTime().ToString());
-			IsolatedStorageFileStream ifs = new IsolatedStorageFileStream(fileName.ToString(), System.IO.FileMode.CreateNew, isoFile);
-
-			try
-			{
-				s.Serialize(ifs, this);
-			}
-			catch (InvalidOperationException ioex)
-			{
-				// This failure is traced only when it carries an inner exception.
-				System.Diagnostics.Trace.WriteLineIf((ioex.InnerException != null),"Serializing authorized transaction data failed.\nInvalid Operation Exception\n " + (ioex.InnerException != null ? ioex.InnerException.Message : string.Empty));
-			}
-			catch (Exception ex)
-			{
-				System.Diagnostics.Trace.WriteLine("Serializing authorized transaction data failed.\n" + ex.Message);
-			}
-			finally
-			{
-				if (ifs != null)
+				try
 				{
-					ifs.Dispose();
+					// A failure to create the folder is only traced. If the folder does not exist,
+					// opening the stream below throws.
+					isoFile.CreateDirectory("Quatezo");
+				}
+				catch (IsolatedStorageException isoex)
+				{
+					System.Diagnostics.Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + isoex.Message);
+				}
+				catch (Exception ex)
+				{
+					System.Diagnostics.Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + ex.Message);
+				}
+		
+				StringBuilder fileName = new StringBuilder();
+				// The file is named after the current time as a Windows file time, in 100-nanosecond
+				// ticks since 1601, for example 130000000000000000.cdt. CreateNew throws if a file
+				// with that name already exists.
+				fileName.AppendFormat (@"Quatezo\{0}.cdt", DateTime.Now.ToFileTime().ToString());
+				IsolatedStorageFileStream ifs = new IsolatedStorageFileStream(fileName.ToString(), System.IO.FileMode.CreateNew, isoFile);
+
+				try
+				{
+					s.Serialize(ifs, this);
+				}
+				catch (InvalidOperationException ioex)
+				{
+					// This failure is traced only when it carries an inner exception.
+					System.Diagnostics.Trace.WriteLineIf((ioex.InnerException != null),"Serializing authorized transaction data failed.\nInvalid Operation Exception\n " + (ioex.InnerException != null ? ioex.InnerException.Message : string.Empty));
+				}
+				catch (Exception ex)
+				{
+					System.Diagnostics.Trace.WriteLine("Serializing authorized transaction data failed.\n" + ex.Message);
+				}
+				finally
+				{
+					if (ifs != null)
+					{
+						ifs.Dispose();
+					}
 				}
 			}
 		}
@@ -796,7 +806,7 @@ namespace Quatezo.CreditCardProcess
 			commparam.Append(tm.ToString("yyyy-MM-dd"));
 			commparam.Append("\t");
 
-			if (merchantIds != null)
+			if (merchantIds != null && merchantIds.Length > 0)
 			{
 				filter.Append(" AND merchantCode in (");
 				foreach (string merchantId in merchantIds)
@@ -851,7 +861,7 @@ namespace Quatezo.CreditCardProcess
 			commparam.Append(toDate.ToString("yyyy-MM-dd"));
 			commparam.Append("\t");
 
-			if (merchantIds != null)
+			if (merchantIds != null && merchantIds.Length > 0)
 			{
 				filter.Append(" AND merchantCode in (");
 				foreach (string merchantId in merchantIds)

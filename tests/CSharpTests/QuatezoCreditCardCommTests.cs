@@ -85,6 +85,7 @@ namespace CSharpTests
             SqlSale().ProcessSale();
             CreditCardPostingBL bl = CommSale();
             DataRow listed = bl.VoidableTransList(Queue, DateTime.Today, new[] { "M1" }, 3).Rows.Cast<DataRow>().Single();
+            Assert.Single(bl.VoidableTransList(Queue, DateTime.Today, new string[0], 3).Rows);
             bl.DBInternalId = Convert.ToInt32(listed["ID"]);
             bl.TransactionId = Convert.ToInt32(listed["AuthTransNo"]);
             bl.TypeOfTransaction = CreditCardTransType.CreditCardVoid;

@@ -105,6 +105,7 @@ namespace CSharpTests
             CreditCardPostingBL bl = Sale();
             bl.ProcessSale();
             Assert.Single(bl.VoidableTransList(Queue, DateTime.Today, new[] { "M1" }, 3).Rows);
+            Assert.Single(bl.VoidableTransList(Queue, DateTime.Today, new string[0], 3).Rows);
             bl.TypeOfTransaction = CreditCardTransType.CreditCardVoid;
             Assert.Equal(ProcessStatus.Authorized, bl.ProcessVoid());
             Assert.Equal("V", QueueRow(bl)["TransType"]);
