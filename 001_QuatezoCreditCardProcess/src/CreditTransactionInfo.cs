@@ -119,7 +119,7 @@ namespace Quatezo.CreditCardProcess
             get { return _transMode; }
             set
             {
-                _transMode = ProcessMode.Production;
+                _transMode = value;
                 SetTransModeValue(value);
             }
         }
@@ -619,7 +619,7 @@ namespace Quatezo.CreditCardProcess
                 Trace.WriteLine(err.ToString());
                 Trace.WriteLine(err.Message);
                 StringBuilder msg = new StringBuilder();
-                msg.AppendFormat("Get recurring profile error.", err.Message);
+                msg.AppendFormat("Get recurring profile error. {0}", err.Message);
                 ErrorMessage = msg.ToString();
                 ErrorMsgObject = err;
                 msg = null;
@@ -668,7 +668,7 @@ namespace Quatezo.CreditCardProcess
                 Trace.WriteLine(err.ToString());
                 Trace.WriteLine(err.Message);
                 StringBuilder msg = new StringBuilder();
-                msg.AppendFormat("CardOnFileCreateProfile error.", err.Message);
+                msg.AppendFormat("CardOnFileCreateProfile error. {0}", err.Message);
                 ErrorMessage = msg.ToString();
                 ErrorMsgObject = err;
                 msg = null;
@@ -718,7 +718,7 @@ namespace Quatezo.CreditCardProcess
                 System.Diagnostics.Trace.WriteLine(err.ToString());
                 System.Diagnostics.Trace.WriteLine(err.Message);
                 StringBuilder msg = new StringBuilder();
-                msg.AppendFormat("Get CardOnFileEditProfile error.", err.Message);
+                msg.AppendFormat("Get CardOnFileEditProfile error. {0}", err.Message);
                 ErrorMessage = msg.ToString();
                 ErrorMsgObject = err;
                 msg = null;
@@ -735,7 +735,11 @@ namespace Quatezo.CreditCardProcess
         {
             try
             {
+                Exception lastError = ErrorMsgObject;
                 CardOnFileInfo cardProfile = CardOnFileGetProfile(Account);
+                // A failed lookup is not taken for a missing profile.
+                if (cardProfile == null && ErrorMsgObject != lastError)
+                    return false;
                 CardOnFileInfo newCard = new CardOnFileInfo();
                 string lookupRefId = Account.Replace('/', '-') + "-" + NSP;
                 newCard.RefID = lookupRefId;
@@ -759,7 +763,7 @@ namespace Quatezo.CreditCardProcess
                 System.Diagnostics.Trace.WriteLine(err.ToString());
                 System.Diagnostics.Trace.WriteLine(err.Message);
                 StringBuilder msg = new StringBuilder();
-                msg.AppendFormat("CardOnFileAddOrEditProfile error.", err.Message);
+                msg.AppendFormat("CardOnFileAddOrEditProfile error. {0}", err.Message);
                 ErrorMessage = msg.ToString();
                 ErrorMsgObject = err;
                 msg = null;
@@ -789,14 +793,14 @@ namespace Quatezo.CreditCardProcess
                     "", cardProfile.RefID, "", "", "",
                     "", "1", "", "", "", "N");
                 System.Diagnostics.Trace.WriteLine("profile set inactive: " + res.Notes);
-                return true;
+                return (res.RecurringID > 0);
             }
             catch (Exception err)
             {
                 System.Diagnostics.Trace.WriteLine(err.ToString());
                 System.Diagnostics.Trace.WriteLine(err.Message);
                 StringBuilder msg = new StringBuilder();
-                msg.AppendFormat("Get CardOnFileEditProfile error.", err.Message);
+                msg.AppendFormat("Get CardOnFileEditProfile error. {0}", err.Message);
                 ErrorMessage = msg.ToString();
                 ErrorMsgObject = err;
                 msg = null;
@@ -1166,42 +1170,45 @@ namespace Quatezo.CreditCardProcess
         private void LogInIsolatedStorage()
         {
             XmlSerializer ser = new XmlSerializer(GetType());
-            IsolatedStorageFile isoStore = IsolatedStorageFile.GetMachineStoreForAssembly();
-            try
+            // The store is closed when the block ends, even when opening the stream throws.
+            using (IsolatedStorageFile isoStore = IsolatedStorageFile.GetMachineStoreForAssembly())
             {
-                isoStore.CreateDirectory("Quatezo");
-            }
-            catch (IsolatedStorageException err)
-            {
-                Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + err.Message);
-            }
-            catch (Exception err)
-            {
-                Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + err.Message);
-            }
-            StringBuilder sb = new StringBuilder();
-            sb.AppendFormat("Quatezo\\{0}.cdt", DateTime.Now.ToFileTime().ToString());
-            IsolatedStorageFileStream isoStream = new IsolatedStorageFileStream(sb.ToString(), FileMode.CreateNew, isoStore);
-            try
-            {
-                ser.Serialize(isoStream, this);
-            }
-            catch (InvalidOperationException err)
-            {
-                if (err.InnerException != null)
+                try
                 {
-                    Trace.WriteLine("Serializing authorized transaction data failed.\nInvalid Operation Exception\n " + err.InnerException.Message);
+                    isoStore.CreateDirectory("Quatezo");
                 }
-            }
-            catch (Exception err)
-            {
-                Trace.WriteLine("Serializing authorized transaction data failed.\n" + err.Message);
-            }
-            finally
-            {
-                if (isoStream != null)
+                catch (IsolatedStorageException err)
                 {
-                    isoStream.Dispose();
+                    Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + err.Message);
+                }
+                catch (Exception err)
+                {
+                    Trace.WriteLine("Creating 'Quatezo' folder in machine IsolatedStorage failed, " + err.Message);
+                }
+                StringBuilder sb = new StringBuilder();
+                sb.AppendFormat("Quatezo\\{0}.cdt", DateTime.Now.ToFileTime().ToString());
+                IsolatedStorageFileStream isoStream = new IsolatedStorageFileStream(sb.ToString(), FileMode.CreateNew, isoStore);
+                try
+                {
+                    ser.Serialize(isoStream, this);
+                }
+                catch (InvalidOperationException err)
+                {
+                    if (err.InnerException != null)
+                    {
+                        Trace.WriteLine("Serializing authorized transaction data failed.\nInvalid Operation Exception\n " + err.InnerException.Message);
+                    }
+                }
+                catch (Exception err)
+                {
+                    Trace.WriteLine("Serializing authorized transaction data failed.\n" + err.Message);
+                }
+                finally
+                {
+                    if (isoStream != null)
+                    {
+                        isoStream.Dispose();
+                    }
                 }
             }
         }
