@@ -43,10 +43,11 @@ namespace Quatezo.CreditCardProcess
 				}
 				catch (CacheException cacex)
 				{
-					// Cache errors are traced and return false, the same result as a missing
+					// Cache errors are traced and passed on, so they are not taken for a missing
 					// account.
 					System.Diagnostics.Trace.WriteLine("UtilityDAL.IsAccountExist caught CacheException");
 					System.Diagnostics.Trace.WriteLine(cacex.Message);
+					throw;
 				}
 				finally
 				{
@@ -83,9 +84,11 @@ namespace Quatezo.CreditCardProcess
 			}
 			catch (Exception ex)
 			{
-				// Any exception from the comm call is traced and reported as false.
+				// Any exception from the comm call is traced and passed on, so it is not taken for
+				// a missing account.
 				System.Diagnostics.Trace.WriteLine("UtilityDAL.IsAccountExist caught Exception");
 				System.Diagnostics.Trace.WriteLine(ex.Message);
+				throw;
 			}
 			return isAccount;
 		}
