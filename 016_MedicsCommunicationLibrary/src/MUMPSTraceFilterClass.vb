@@ -46,8 +46,8 @@ Public Class MUMPSTraceFilterClass
         ' If the message is not XML, do not trace
         '
         ThisXMLTrace_B = False
-        ' Messages not starting with the class name are never parsed and stay rejected.
-        If formatOrMessage.StartsWith(TraceMessageClass.ClassName) Then
+        ' Messages not starting with the class name (or none, as from TraceData) are never parsed and stay rejected.
+        If formatOrMessage IsNot Nothing AndAlso formatOrMessage.StartsWith(TraceMessageClass.ClassName) Then
             ThisTraceMessageClass = New TraceMessageClass(formatOrMessage)
             With ThisTraceMessageClass.ApplicationInfo
                 ThisXMLTrace_B = _

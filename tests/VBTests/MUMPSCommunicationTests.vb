@@ -97,6 +97,15 @@ Public Class MUMPSCommunicationTests
     End Sub
 
     <Fact>
+    Public Sub TraceFilterRejectsAnEntryWithoutMessage()
+        Dim written As New IO.StringWriter()
+        Dim listener As New TextWriterTraceListener(written) With {.Filter = New MUMPSTraceFilterClass(True)}
+        listener.TraceData(New TraceEventCache(), "Other", TraceEventType.Information, 1, "data")
+        listener.Flush()
+        Assert.Equal("", written.ToString())
+    End Sub
+
+    <Fact>
     Public Sub ImmediateAndAddressRequestsRaiseAnEventPerRow()
         Using standIn As New MumpsStandInProcess()
             Dim client As MUMPSCommunication = Connect(standIn, "ANNA")
