@@ -686,7 +686,8 @@ Imports System.Reflection
                 End Try
 
                 'Close connection
-                ServerStreamM.Dispose()
+                If ServerStreamM IsNot Nothing Then ServerStreamM.Dispose()
+                ServerSocketM.Close()
 
                 'For next connection
                 ServerStreamM = Nothing
@@ -1251,8 +1252,10 @@ Imports System.Reflection
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
                 'Check for broken connection
-                'Server currently reconnects automatically
+                'Server currently reconnects automatically - retried once, as a network failure
+                If SendLastRetryBoolean Then Throw
                 ReceiveBooleanM = True
+                SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -1465,8 +1468,10 @@ Imports System.Reflection
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
                 'Check for broken connection
-                'Server currently reconnects automatically
+                'Server currently reconnects automatically - retried once, as a network failure
+                If SendLastRetryBoolean Then Throw
                 ReceiveBooleanM = True
+                SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -1527,7 +1532,8 @@ Imports System.Reflection
             ReceiveBufferByteA(4) = BYTE_DATABASE_DELIMITER_COMMAND Then
 
             'Check for error |eror:
-            If (ReceiveBufferByteA(5) = BYTE_DATABASE_TEXT_ERROR_UCASE_1 OrElse ReceiveBufferByteA(5) = BYTE_DATABASE_TEXT_ERROR_LCASE_1) AndAlso
+            If ReceiveBufferByteA.Length >= ERROR_TEXT_START AndAlso
+                (ReceiveBufferByteA(5) = BYTE_DATABASE_TEXT_ERROR_UCASE_1 OrElse ReceiveBufferByteA(5) = BYTE_DATABASE_TEXT_ERROR_LCASE_1) AndAlso
                     (ReceiveBufferByteA(6) = BYTE_DATABASE_TEXT_ERROR_UCASE_2 OrElse ReceiveBufferByteA(6) = BYTE_DATABASE_TEXT_ERROR_LCASE_2) AndAlso
                         (ReceiveBufferByteA(7) = BYTE_DATABASE_TEXT_ERROR_UCASE_3 OrElse ReceiveBufferByteA(7) = BYTE_DATABASE_TEXT_ERROR_LCASE_3) AndAlso
                             (ReceiveBufferByteA(8) = BYTE_DATABASE_TEXT_ERROR_UCASE_4 OrElse ReceiveBufferByteA(8) = BYTE_DATABASE_TEXT_ERROR_LCASE_4) AndAlso
@@ -1760,8 +1766,10 @@ Imports System.Reflection
                 Catch MCCCE As MedicsCommunicationConnectionClosedException
 
                     'Check for broken connection
-                    'Server currently reconnects automatically
+                    'Server currently reconnects automatically - retried once, as a network failure
+                    If SendLastRetryBoolean Then Throw
                     ReceiveBooleanM = True
+                    SendLastRetryBoolean = True
 
                 Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -1935,8 +1943,10 @@ Imports System.Reflection
                 Catch MCCCE As MedicsCommunicationConnectionClosedException
 
                     'Check for broken connection
-                    'Server currently reconnects automatically
+                    'Server currently reconnects automatically - retried once, as a network failure
+                    If SendLastRetryBoolean Then Throw
                     ReceiveBooleanM = True
+                    SendLastRetryBoolean = True
 
                 Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -1987,6 +1997,17 @@ Imports System.Reflection
 
                 End Try 'Retry connection closed
             Loop 'Send with retry
+
+            'Check for no error on end record
+            If Not ReceiveString.StartsWith("|OK||") Then
+
+                Throw New MedicsCommunicationMissingBeginningException("Missing beginning status")
+
+            ElseIf ReceiveString.Substring(5).StartsWith(ERROR_TRIGGER_TEXT) Then
+
+                Throw New MedicsCommunicationServerException(ReceiveString.Substring(ERROR_TEXT_START))
+
+            End If 'Check no error
 
         End If 'Check for END option
 
@@ -2110,8 +2131,10 @@ Imports System.Reflection
 
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
-                'Check for broken connection
+                'Check for broken connection - retried once, as a network failure
+                If SendLastRetryBoolean Then Throw
                 ReceiveBooleanM = True
+                SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -2287,8 +2310,10 @@ Imports System.Reflection
 
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
-                'Check for broken connection
+                'Check for broken connection - retried once, as a network failure
+                If SendLastRetryBoolean Then Throw
                 ReceiveBooleanM = True
+                SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -2461,8 +2486,10 @@ Imports System.Reflection
 
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
-                'Check for broken connection
+                'Check for broken connection - retried once, as a network failure
+                If ReceiveRetryBooleanM Then Throw
                 ReceiveBooleanM = True
+                ReceiveRetryBooleanM = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -2655,8 +2682,10 @@ Imports System.Reflection
 
             Catch MCCCE As MedicsCommunicationConnectionClosedException
 
-                'Check for broken connection
+                'Check for broken connection - retried once, as a network failure
+                If ReceiveRetryBooleanM Then Throw
                 ReceiveBooleanM = True
+                ReceiveRetryBooleanM = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
 
@@ -2878,8 +2907,8 @@ Imports System.Reflection
     Private Function RequestLengthAdd(ByVal RequestString_IN As String,
                                         Optional ByVal AdditionalBytesInteger_IN As Integer = 0) As String
 
-        'Calculate size
-        Dim RowSizeLengthInteger As Integer = RequestString_IN.Length + AdditionalBytesInteger_IN
+        'Calculate size in bytes as sent
+        Dim RowSizeLengthInteger As Integer = Text.Encoding.Default.GetByteCount(RequestString_IN) + AdditionalBytesInteger_IN
 
         'Large rows are sent with the large row trigger followed by
         'the 7 digit length so that large sets of data can be transferred.
@@ -2992,12 +3021,13 @@ Imports System.Reflection
             ServerAsyncEventM = New ManualResetEvent(True)
         End If 'Check for no event object
 
-        'Check for closed socket / first time
+        'Check for closed socket / first time / failed connection
         'Don't create on every pass
         'Note that shutdown closes the socket
-        If ServerSocketM Is Nothing Then
+        If ServerSocketM Is Nothing OrElse ServerSocketStateM = SocketStateEnum.Error_Connect Then
             Try
 
+                If ServerSocketM IsNot Nothing Then ServerSocketM.Close()
                 ServerSocketStateM = SocketStateEnum.Disconnected
 
                 'Create TCP socket

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Runtime.InteropServices
 Imports System.Text
 Imports MedicsCommunicationLibrary
@@ -55,6 +57,7 @@ Public Class MUMPSCommunicationTests
             Dim data As Byte() = {0, 124, 255, 10, 65, 124, 124, 1, 2}
             Assert.Equal("9", client.SetDataBytes("|SET|TEST|DOC", data, 4, True))
             Assert.Equal(data, client.GetDataBytes("|GET|TEST|DOC"))
+            Assert.Empty(client.GetDataBytes("|GET|LOGOFF"))
             Dim rows As List(Of Byte()) = client.GetDataBytesList("|GET|TEST|DOC")
             Assert.Equal(2, rows.Count)
             Assert.Equal("|END|", Encoding.ASCII.GetString(rows(1)))
@@ -79,6 +82,8 @@ Public Class MUMPSCommunicationTests
             Assert.Equal("Undefined TEST|NONE", failure.Message)
             Assert.Throws(Of MedicsCommunicationServerException)(Function() client.GetDataBytes("|GET|TEST|NONE"))
             Assert.Throws(Of MedicsCommunicationServerErrorException)(Function() client.GetDataString("|POS|TEST|NONE"))
+            ' the end record's answer too
+            Assert.Throws(Of MedicsCommunicationServerException)(Function() client.SetDataBytes("|SET|ADDHNDL", New Byte() {}, 100, True))
         End Using
     End Sub
 
@@ -93,6 +98,47 @@ Public Class MUMPSCommunicationTests
         End Using
         Using restarted As New MumpsStandInProcess("", port)
             Assert.Equal("3", client.SetDataBytes("|SET|TEST|NOTE", {1, 2, 3}, 100, False))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServerThatKeepsClosingFailsTheRequestAfterOneReconnect()
+        Dim closer As New TcpListener(IPAddress.Loopback, 0)
+        closer.Start()
+        Dim accepted As Integer = 0
+        Task.Run(Sub()
+                     Do While accepted < 5
+                         Using connection As TcpClient = closer.AcceptTcpClient()
+                             connection.GetStream().Read(New Byte(999) {}, 0, 1000)
+                             Threading.Interlocked.Increment(accepted)
+                         End Using
+                     Loop
+                     closer.Stop()
+                 End Sub)
+        Dim client As New MUMPSCommunication("127.0.0.1", CType(closer.LocalEndpoint, IPEndPoint).Port, 10)
+        client.ClientInitialize("ANNA", "secret", "E1")
+        Assert.Throws(Of MedicsCommunicationConnectionClosedException)(Function() client.GetDataString("|GET|TEST|NOTE"))
+        Assert.Equal(2, accepted)
+        closer.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub FailedConnectIsDisconnectedAndTriedAgain()
+        ' the server takes the connection but does not answer the SSL handshake in time
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        Dim port As Integer = CType(silent.LocalEndpoint, IPEndPoint).Port
+        Dim secure As New MUMPSCommunication("127.0.0.1", port, port, True, 1)
+        Assert.Throws(Of MedicsCommunicationTimeoutException)(Function() secure.GetDataString("|GET|TEST|NOTE"))
+        secure.ServerDisconnect()
+        silent.Stop()
+
+        ' refused while the server is down, answered once it is back
+        Dim client As New MUMPSCommunication("127.0.0.1", port, 10)
+        client.ClientInitialize("ANNA", "secret", "E1")
+        Assert.Throws(Of MedicsCommunicationConnectionFailureException)(Function() client.GetDataString("|GET|TEST|NOTE"))
+        Using restarted As New MumpsStandInProcess("", port)
+            Assert.Equal("2", client.SetDataBytes("|SET|TEST|NOTE", {1, 2}, 100, False))
         End Using
     End Sub
 
