@@ -152,8 +152,13 @@ Imports System.Reflection
     'Listener socket
     Private ListenerSocketM As Socket = Nothing        'Listener socket
 
-    'Receive buffer
-    Private ReceiveBufferByteAM(RECEIVE_BUFFER_SIZE - 1) As Byte        'Receive buffer
+    'Receive buffer, one per thread as the listener receives on a pool thread
+    Private ReceiveBufferThreadM As New ThreadLocal(Of Byte())(Function() New Byte(RECEIVE_BUFFER_SIZE - 1) {})
+    Private ReadOnly Property ReceiveBufferByteAM As Byte()
+        Get
+            Return ReceiveBufferThreadM.Value
+        End Get
+    End Property
 
     'SSL
     Private UseSSLBooleanM As Boolean = False        'SSL enabled
@@ -782,7 +787,8 @@ Imports System.Reflection
                 'Unable to close - will be recreated
             End Try
 
-            'Recreate a socket for next receive
+            'Release the port and the pending accept, recreate a socket for next receive
+            ListenerSocketM.Close()
             ListenerSocketM = Nothing
 
         End If
@@ -824,9 +830,12 @@ Imports System.Reflection
             Try
 
                 'Recreate socket
+                ListenerSocketM.Close()
                 ListenerSocketM = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                 ListenerSocketM.ExclusiveAddressUse = True
 
+                'IPV4 socket - other addresses are not supported
+                If ListenerIPAddress.AddressFamily <> AddressFamily.InterNetwork Then Throw New NotSupportedException()
                 ListenerIPEndPoint = New IPEndPoint(ListenerIPAddress, ListenerPortInteger)
 
                 ListenerSocketM.Bind(ListenerIPEndPoint)
@@ -2942,7 +2951,16 @@ Imports System.Reflection
 
         TraceSourceF.TraceEvent(TraceEventType.Information, 1000, "Starting")
 
-        Dim ListenerAcceptSocketM As Socket = ListenerSocketM.EndAccept(AsyncResult_IN)        'Connection
+        Dim ListenerAcceptSocketM As Socket        'Connection
+        Try
+
+            ListenerAcceptSocketM = ListenerSocketM.EndAccept(AsyncResult_IN)
+
+        Catch E As Exception
+
+            'Listener closed (ListenerDisconnect)
+            Return
+        End Try
         Dim ListenerAcceptStreamM As NetworkStream = New System.Net.Sockets.NetworkStream(ListenerAcceptSocketM)        'Connection stream
         Dim ListenerReadBooleanM As Boolean = True        'Read flag - until |END|
 
@@ -2991,6 +3009,10 @@ Imports System.Reflection
 
             TraceSourceF.TraceException(1050, E1)
         End Try
+
+        'Close this connection
+        ListenerAcceptStreamM.Close()
+        ListenerAcceptSocketM.Close()
 
         Try
 

@@ -143,6 +143,22 @@ Public Class MUMPSCommunicationTests
     End Sub
 
     <Fact>
+    Public Sub ListenerDisconnectFreesItsPort()
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim start As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim first As New MUMPSCommunication()
+        first.ListenerSocketCreate(start, 10)
+        Dim port As Integer = first.ListenerPort
+        first.ListenerDisconnect()
+        Dim second As New MUMPSCommunication()
+        second.ListenerSocketCreate(port, 10)
+        Assert.Equal(port, second.ListenerPort)
+        second.ListenerDisconnect()
+    End Sub
+
+    <Fact>
     Public Sub TraceFilterRejectsAnEntryWithoutMessage()
         Dim written As New IO.StringWriter()
         Dim listener As New TextWriterTraceListener(written) With {.Filter = New MUMPSTraceFilterClass(True)}
