@@ -39,8 +39,8 @@ Public Class DateSelectionForm
         Me.New()
 
         If AllowFutureDateBoolean_IN = False Then
-            ' MaxDate must be set before DateValue, because SetDate throws when the date falls
-            ' outside MinDate..MaxDate, for example a future date or one before 1850.
+            ' MaxDate must be set before DateValue, which brings a date outside MinDate..MaxDate,
+            ' for example a future date or one before 1850, to the nearest allowed date.
             DateSelectionCalendar.MaxDate = Today
         End If
 
@@ -55,6 +55,9 @@ Public Class DateSelectionForm
             Return DateSelectionCalendar.SelectionStart
         End Get
         Set(ByVal NewDateTimeValue As DateTime)
+            ' SetDate throws for a date outside MinDate..MaxDate.
+            If NewDateTimeValue > DateSelectionCalendar.MaxDate Then NewDateTimeValue = DateSelectionCalendar.MaxDate
+            If NewDateTimeValue < DateSelectionCalendar.MinDate Then NewDateTimeValue = DateSelectionCalendar.MinDate
             DateSelectionCalendar.SetDate(NewDateTimeValue)
         End Set
     End Property

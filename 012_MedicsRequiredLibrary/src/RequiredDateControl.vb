@@ -30,7 +30,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
         Get
             ' An invalid or empty entry reads as 01/01/1850, the same lower bound the setter
             ' clamps to.
-            If DateValid Then Return CDate(Text)
+            If DateValid Then Return Date.ParseExact(Text, FORMAT_DATE, Nothing)
             Return #01/01/1850#
         End Get
         Set(ByVal NewDate_IN As Date)
@@ -48,7 +48,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
 
     Public ReadOnly Property DateValid() As Boolean
         Get
-            Return IsDate(Text)
+            Return Date.TryParseExact(Text, FORMAT_DATE, Nothing, Globalization.DateTimeStyles.None, Nothing)
         End Get
     End Property
 

@@ -567,6 +567,7 @@ Partial Public Class RequiredGridControl
         If RequiredEnabled AndAlso Enabled Then
             For RowInteger = 1 To Me.Rows
                 For ColInteger = 1 To Me.Cols
+                    CreateColRowCell(GridDataAPM, ColInteger, RowInteger)
                     If GridDataAPM(ColInteger, RowInteger).RequiredNeeded() Then
                         TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - False")
                         Return False
@@ -982,6 +983,7 @@ Partial Public Class RequiredGridControl
         If RowIndexInteger_IN >= 0 AndAlso RowIndexInteger_IN <= Rows AndAlso _
            ColIndexInteger_IN >= 0 AndAlso ColIndexInteger_IN <= Cols Then
 
+            CreateColRowCell(GridDataAPM, ColIndexInteger_IN, RowIndexInteger_IN)
             TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
             Return CellDataString(GridDataAPM(ColIndexInteger_IN, RowIndexInteger_IN))
         End If
@@ -1811,6 +1813,7 @@ Partial Public Class RequiredGridControl
 
         For RowInteger_code As Integer = StartingRowInteger_IN To EndingRowInteger_IN
             For ColInteger_code As Integer = 1 To Cols
+                CreateColRowCell(GridDataAPM, ColInteger_code, RowInteger_code)
                 GridDataAPM(ColInteger_code, RowInteger_code).SetFormatChanged()
             Next
         Next
@@ -1948,6 +1951,7 @@ Partial Public Class RequiredGridControl
         For RowInteger As Integer = 1 To Rows
             ReDim DataRow(Cols)
             For ColInteger As Integer = 0 To Cols
+                CreateColRowCell(GridDataAPM, ColInteger, RowInteger)
                 DataRow(ColInteger) = GridDataAPM(ColInteger, RowInteger)
             Next ColInteger
 
@@ -2148,7 +2152,9 @@ Partial Public Class RequiredGridControl
             With e.Graphics
                 ' The whole cell rectangle is filled first, so the colour rules from
                 ' CellBackgroundColor replace anything the grid would have painted.
-                .FillRectangle(New SolidBrush(CellBackgroundColor(e.Row, e.Col)), e.Bounds)
+                Using BackBrush As New SolidBrush(CellBackgroundColor(e.Row, e.Col))
+                    .FillRectangle(BackBrush, e.Bounds)
+                End Using
 
                 Dim Size As SizeF = .MeasureString(MedicsCell.Text, MedicsCell.Font)
                 Dim Width As Integer = CommonCodeClass.NumberToInteger(Size.Width)
@@ -2169,13 +2175,17 @@ Partial Public Class RequiredGridControl
                         ' Example: bounds 40 wide and 18 high give offsets (40 - 12) \ 2 = 14 and
                         ' (18 - 12) \ 2 = 3. The tick is drawn through three points only when the
                         ' text reads as true.
-                        .DrawRectangle(New Pen(MedicsCell.ForeColor, 1), New Rectangle(LeftInteger, TopInteger, 12, 12))
+                        Using BoxPen As New Pen(MedicsCell.ForeColor, 1)
+                            .DrawRectangle(BoxPen, New Rectangle(LeftInteger, TopInteger, 12, 12))
+                        End Using
 
                         If CommonCodeClass.StringToBoolean(MedicsCell.Text) Then
                             Dim PointA As Point = New Point(LeftInteger + 1, TopInteger + 6)
                             Dim PointB As Point = New Point(LeftInteger + 4, TopInteger + 9)
                             Dim PointC As Point = New Point(LeftInteger + 11, TopInteger + 2)
-                            .DrawLines(New Pen(MedicsCell.ForeColor, 2), New Point() {PointA, PointB, PointC})
+                            Using TickPen As New Pen(MedicsCell.ForeColor, 2)
+                                .DrawLines(TickPen, New Point() {PointA, PointB, PointC})
+                            End Using
                         End If
 
                         DrawText = False
@@ -2236,7 +2246,9 @@ Partial Public Class RequiredGridControl
                         End Select
                     End If
 
-                    .DrawString(MedicsCell.Text, MedicsCell.Font, New SolidBrush(MedicsCell.ForeColor), XLeft, YTop)
+                    Using TextBrush As New SolidBrush(MedicsCell.ForeColor)
+                        .DrawString(MedicsCell.Text, MedicsCell.Font, TextBrush, XLeft, YTop)
+                    End Using
                 End If
             End With
 

@@ -76,6 +76,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
     If e.KeyChar >= ChrW(&H30) AndAlso e.KeyChar <= ChrW(&H39) Then
     ElseIf e.KeyChar = ChrW(Keys.Back) Then
     ElseIf e.KeyChar = "."c Then 'decimals not permitted
+      e.Handled = True
     ElseIf e.KeyChar = "-"c Then
 
       ' A minus sign is accepted only as the first character and only when negatives are in range.

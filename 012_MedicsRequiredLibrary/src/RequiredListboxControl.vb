@@ -31,6 +31,13 @@ Imports MedicsCommonLibrary.CommonProceduresCode
       TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
     End Function
 
+    Public Overrides Sub Clear()
+      TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
+      MyBase.Clear()
+      RaiseEvent ItemCountChanged(Me, New System.EventArgs)
+      TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
+    End Sub
+
     Public Overloads Sub Remove(ByVal Value_IN As Object)
       TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
       MyBase.Remove(Value_IN)

@@ -66,7 +66,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
     'The Mask is not full only if the user omitted some of the optional mask parts.
     'It is incomplete when the text box was empty or has required portions of the mask 
     '(such as character or digit) that have not been entered
-    If RequiredEnabled AndAlso Enabled AndAlso Not MaskFull Then
+    If RequiredEnabled AndAlso Enabled AndAlso Not MaskCompleted Then
       Return False
     End If
 
@@ -146,7 +146,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
   'This line of code is the appropriate way to intercalate the user's changes
   Private Sub RequiredMaskedTextboxControl_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.TextChanged
     TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
-    ' Refresh leads to OnInvalidated, so the colour follows each keystroke as MaskFull changes.
+    ' Refresh leads to OnInvalidated, so the colour follows each keystroke as MaskCompleted changes.
     Refresh()
     TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
   End Sub

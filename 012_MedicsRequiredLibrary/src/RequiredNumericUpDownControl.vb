@@ -198,8 +198,8 @@ Option Strict On
     Protected Overrides Sub OnInvalidated(ByVal e As System.Windows.Forms.InvalidateEventArgs)
         TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
 
-        ' A Static local in an instance method is kept per instance. It flips on every call, so
-        ' the color is recomputed only on alternate invalidations.
+        ' A Static local in an instance method is kept per instance. It is set while
+        ' BackgroundColorSet runs, so the invalidation that its color change causes is skipped.
         Static SkipRefresh As Boolean = False
 
         'This method supersedes special handling for a common delegated (ie. standardized) routine because there is no point in having two separate handlers
@@ -213,6 +213,7 @@ Option Strict On
 
 
             BackgroundColorSet()
+            SkipRefresh = False
         End If
 
         ' Runs on every call, including the skipped ones.

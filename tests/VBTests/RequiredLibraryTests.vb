@@ -80,6 +80,21 @@ Public Class RequiredLibraryTests
             Text.Text = ""
             Assert.True(Text.RequiredEntered())
             Assert.Equal(SystemColors.Control, CType(Text, Control).BackColor)
+
+            ' Emptied again: a cleared list tells its owner, a cleared up-down after a repaint that
+            ' kept its colour shows the required colour.
+            Dim CountChanges As Integer = 0
+            AddHandler List.Items.ItemCountChanged, Sub() CountChanges += 1
+            List.Items.Clear()
+            Assert.Equal(1, CountChanges)
+            UpDown.Refresh()
+            UpDown.Text = ""
+            UpDown.Refresh()
+            Assert.Equal(Color.Aqua, CType(UpDown, Control).BackColor)
+            ' Optional mask positions may stay blank.
+            Masked.Mask = "00-99"
+            Masked.Text = "12"
+            Assert.True(Masked.RequiredEntered())
         End Using
     End Sub
 
@@ -138,7 +153,31 @@ Public Class RequiredLibraryTests
                                                      Calendar.AcceptButton.PerformClick()
                                                  End Sub)
             Assert.Equal(#2/1/2021#, Box.DateValue)
+
+            ' A typed future date opens the calendar on today, the latest date it allows.
+            Dim Opened As Date
+            Box.Text = Format(Today.AddDays(3), "MM/dd/yyyy")
+            WithModal(Sub() Box.ShowCalendar(), Sub(Calendar)
+                                                     Opened = DirectCast(Calendar, DateSelectionForm).DateValue
+                                                     Calendar.Close()
+                                                 End Sub)
+            Assert.Equal(Today, Opened)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub DateControlKeepsMonthFirstUnderDayFirstCulture()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Dim Box As New RequiredDateControl
+            For Each Value As Date In {#3/4/2020#, #3/13/2020#}
+                Box.DateValue = Value
+                Assert.Equal(Value, Box.DateValue)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
     End Sub
 
     <Fact>
@@ -220,6 +259,22 @@ Public Class RequiredLibraryTests
         Grid.Sort(1, False)
         Assert.Equal({"Dee", "Cy", "Bob"}, {Grid.CellText(1, 1), Grid.CellText(2, 1), Grid.CellText(3, 1)})
         Assert.Equal(1, Grid.RowKeyIndex("Dee"))
+    End Sub
+
+    <Fact>
+    Public Sub GridRowsAddedByCountAreUsable()
+        ' Each step meets a row whose cells were never made.
+        Dim Grid As RequiredGridControl = ParsedGrid()
+        Grid.RequiredEnabled = True
+        Grid.Rows = 3
+        Grid.Sort(1)
+        Assert.Equal({"", "Ann"}, {Grid.CellText(1, 1), Grid.CellText(2, 1)})
+        Grid.Rows = 4
+        Grid.DisplayRefresh(4, 4)
+        Grid.Rows = 5
+        Assert.True(Grid.RequiredEntered())
+        Grid.Rows = 6
+        Assert.Equal("Visits|Name|Age" & vbCr & "||" & vbCr & "|Ann|30" & vbCr & "|Bob|25" & vbCr & "||" & vbCr & "||" & vbCr & "||", Grid.GridDataString(vbCr, "|"))
     End Sub
 
     <Fact>
