@@ -135,7 +135,7 @@ Public Class Form
                 SaveAndExit()
             Else
                 SigPlusNET1.LCDRefresh(0, 0, 0, 240, 64)
-                SigPlusNET1.LCDSendGraphic(0, 2, 4, 20, please)
+                If please IsNot Nothing Then SigPlusNET1.LCDSendGraphic(0, 2, 4, 20, please)
                 ' This blocks the UI thread. The timer is already off, so no tick runs in between.
                 Threading.Thread.Sleep(750) 'wait 3/4 of a second
                 SigPlusNET1.ClearTablet()
@@ -314,8 +314,9 @@ Public Class Form
     End Sub
 
     Private Function GetXDpi() As Single
-        Dim g As Graphics = Me.CreateGraphics
-        GetXDpi = g.DpiX
+        Using g As Graphics = Me.CreateGraphics
+            GetXDpi = g.DpiX
+        End Using
     End Function
 
     'Check screen resolution in pixels and DPI
