@@ -23,6 +23,7 @@ Public Class MainForm
          End If
 
       End With
+      dlgOpenFile.Dispose()
 
    End Sub
 

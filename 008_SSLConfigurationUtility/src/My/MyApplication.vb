@@ -79,8 +79,8 @@ Namespace My
           End If
 
         Next
-        ' A port below 5000 also leaves the window to open.
-        If (ConfigurationArgumentString_OUT <> "") AndAlso (ServerIpAddressArgumentString_OUT <> "") AndAlso (ServerPortArgumentInteger_OUT >= 5000) AndAlso (LocalPortArgumentInteger_OUT >= 5000) Then
+        ' A port outside 5000 to 65535 also leaves the window to open.
+        If (ConfigurationArgumentString_OUT <> "") AndAlso (ServerIpAddressArgumentString_OUT <> "") AndAlso (ServerPortArgumentInteger_OUT >= 5000) AndAlso (LocalPortArgumentInteger_OUT >= 5000) AndAlso (ServerPortArgumentInteger_OUT <= 65535) AndAlso (LocalPortArgumentInteger_OUT <= 65535) Then
           'Do not launch the application and instead save the values
           ConfigurationSave(ConfigurationArgumentString_OUT, ServerIpAddressArgumentString_OUT, ServerPortArgumentInteger_OUT, LocalPortArgumentInteger_OUT)
           ' Cancelling startup exits before the main form is created, so no window is shown.
