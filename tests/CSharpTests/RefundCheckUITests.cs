@@ -13,6 +13,11 @@ using Xunit;
 
 namespace CSharpTests
 {
+    // Printing shows a status window that another test's dialog loop would take for its own.
+    [CollectionDefinition("Printing", DisableParallelization = true)]
+    public class PrintingCollection { }
+
+    [Collection("Printing")]
     public class RefundCheckUITests
     {
         static T Item<T>(RefundPrintForm form, string name)
