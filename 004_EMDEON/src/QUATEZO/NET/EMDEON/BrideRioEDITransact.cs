@@ -348,14 +348,14 @@ namespace QUATEZO.NET.EMDEON
 
                         // The connection check runs when IGNORENETCHECK is absent or equals FALSE
                         // in any letter case. Any other value skips the check.
-                        bool ignoreNetCheck = true;
+                        bool checkNet = true;
                         if (ConfigurationManager.AppSettings["IGNORENETCHECK"] != null)
                         {
-                            ignoreNetCheck = ConfigurationManager.AppSettings["IGNORENETCHECK"].ToUpper() == "FALSE";
+                            checkNet = ConfigurationManager.AppSettings["IGNORENETCHECK"].ToUpper() == "FALSE";
                         }
 
                         // Check for Network Connectivity.....
-                        if(ignoreNetCheck==true && IsConnectedToInternet() == false)
+                        if(checkNet==true && IsConnectedToInternet() == false)
                         {
                                 t.WriteLine("OOOPS  No Internet Connection....Quiting program");
                                 statusForm.SetStatusText2("OOOPS  No Internet Connection....Quiting program");
