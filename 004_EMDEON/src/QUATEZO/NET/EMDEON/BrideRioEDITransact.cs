@@ -284,7 +284,7 @@ namespace QUATEZO.NET.EMDEON
                     try
                     {
 
-                        t.WriteLine("Logging Starts..." + System.DateTime.Now.ToShortDateString().ToString() + " " + System.DateTime.Now.ToLongTimeString().ToString());
+                        t.WriteLine("Logging Starts..." + System.DateTime.Now.ToShortDateString() + " " + System.DateTime.Now.ToLongTimeString());
 
                         // The protocol is logged before and after it is set to TLS 1.2. The
                         // setting is process-wide and must come before any service call.
@@ -639,7 +639,7 @@ namespace QUATEZO.NET.EMDEON
 
                         // Runs on every exit from the inner try, including the early returns, so
                         // the log always gets its end line.
-                        t.WriteLine("\r\nEnd Logging..." + System.DateTime.Now.ToShortDateString().ToString() + " " + System.DateTime.Now.ToLongTimeString().ToString());
+                        t.WriteLine("\r\nEnd Logging..." + System.DateTime.Now.ToShortDateString() + " " + System.DateTime.Now.ToLongTimeString());
                         t.Flush();
                         t.Close();
                         logFile.Close();
