@@ -200,7 +200,7 @@ namespace QUATEZO.NET.EMDEON
             FileStream logFile;
             StreamWriter logWrite;
             bool bCheckNet;
-            string returnURL;
+            string outputFileName;
 
             try
             {
@@ -275,10 +275,10 @@ namespace QUATEZO.NET.EMDEON
                         // and only "" is treated as empty. The delete above used the original
                         // path, so a leftover temp.rpt is replaced only by the delete each fetch
                         // branch runs before writing.
-                        returnURL = pa.outputFilePath;
-                        if (returnURL == "")
+                        outputFileName = pa.outputFilePath;
+                        if (outputFileName == "")
                         {
-                            returnURL = "temp.rpt";
+                            outputFileName = "temp.rpt";
                         }
                         bCheckNet = true;
                         // The check stays on when the IGNORENETCHECK key is missing or reads FALSE
@@ -409,15 +409,15 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
-                                        if (File.Exists(returnURL))
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
                                         // The report holds the bytes decoded from Response, not
                                         // the Response text itself; the using block closes the
                                         // file before the log moves on.
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             // Convert.FromBase64String throws FormatException for
                                             // text that is not Base64 and ArgumentNullException
@@ -448,12 +448,12 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
-                                        if (File.Exists(returnURL))
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -525,12 +525,12 @@ namespace QUATEZO.NET.EMDEON
 
 
                             // GETMCT fetches with GetFile under the MCT code and writes the
-                            // decoded reply to returnURL. Like MCT, it never raises the credential
+                            // decoded reply to outputFileName. Like MCT, it never raises the credential
                             // box.
                             case "GETMCT":
                                 //=============================================
                                 sf.SetStatusText2("MESSAGE TYPE : MCT (BATCH CLAIM RECEIVE TEST)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
 
                                 if (pa.testorProd)
                                 {
@@ -544,13 +544,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -572,13 +572,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -641,11 +641,11 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // GETHCT has the same shape as GETMCT under the HCT code: fetch,
-                            // decode into returnURL, no credential box.
+                            // decode into outputFileName, no credential box.
                             case "GETHCT":
                                 //=============================================
                                 sf.SetStatusText2("MESSAGE TYPE : HCT (BATCH CLAIM RECEIVE TEST)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
 
@@ -656,13 +656,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -682,13 +682,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -770,12 +770,12 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // GETMCD fetches under the MCD code and writes the decoded reply to
-                            // returnURL. Known credential codes raise the box.
+                            // outputFileName. Known credential codes raise the box.
                             case "GETMCD":
                                 //=============================================
 
                                 sf.SetStatusText1("MESSAGE TYPE : GETMCD (BATCH CLAIM RECEIVE PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
 
@@ -786,14 +786,14 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -818,14 +818,14 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -908,7 +908,7 @@ namespace QUATEZO.NET.EMDEON
                                 //=============================================
 
                                 sf.SetStatusText1("MESSAGE TYPE :GET HCD (BATCH CLAIM RECEIVE PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
 
@@ -919,13 +919,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -950,13 +950,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -981,7 +981,7 @@ namespace QUATEZO.NET.EMDEON
                             case "AEV":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :AEV (BATCH ELIGIBILITY PROD)");
-                                sf.SetStatusText2("Put File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Put File " + outputFileName + ". Please wait...");
 
                                 if (pa.testorProd)
                                 {
@@ -1034,11 +1034,11 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // GETAEV fetches under the AEV code and writes the decoded reply to
-                            // returnURL.
+                            // outputFileName.
                             case "GETAEV":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :GET ERA (BATCH RECEIVE ELIG PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "AEV");
@@ -1047,13 +1047,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1078,13 +1078,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1108,7 +1108,7 @@ namespace QUATEZO.NET.EMDEON
                             case "AET":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :AEV (BATCH ELIGIBILITY TEST MODE)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "AET");
@@ -1117,13 +1117,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1148,13 +1148,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1175,11 +1175,11 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // ERA is a fetch only: GetFile under the ERA code, with the decoded
-                            // reply written to returnURL.
+                            // reply written to outputFileName.
                             case "ERA":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :AEV (BATCH RECON PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "ERA");
@@ -1188,13 +1188,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1219,13 +1219,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1248,7 +1248,7 @@ namespace QUATEZO.NET.EMDEON
                             case "ERT":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :AEV (BATCH RECON TEST)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "ERT");
@@ -1257,13 +1257,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1288,13 +1288,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1315,11 +1315,11 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // ELR reads and uploads the input file. Unlike the other PutFile
-                            // cases, it decodes a successful reply into returnURL, so that reply
+                            // cases, it decodes a successful reply into outputFileName, so that reply
                             // has to be Base64 text.
                             case "ELR":
                                 sf.SetStatusText1("MESSAGE TYPE :ELR (BATCH ELIGIBILITY ROSTER PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
 
                                 if (pa.testorProd)
                                 {
@@ -1330,15 +1330,15 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Put File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
                                         // The report file is replaced only on success; a failure
                                         // leaves whatever the early delete did not remove.
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1359,7 +1359,7 @@ namespace QUATEZO.NET.EMDEON
                                 else
                                 {
                                     // Production branch: same upload and same decode of the reply
-                                    // into returnURL.
+                                    // into outputFileName.
                                     oitsreturn_prod = oITS_Prod.PutFile(pa.username, pa.password, "ELR",
                                                                       encodeStringAsBase64(pa.inputFilePath, logWrite));
                                     logWrite.WriteLine("STATUSCODE=" + oitsreturn_prod.ErrorCode);
@@ -1367,13 +1367,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1394,11 +1394,11 @@ namespace QUATEZO.NET.EMDEON
                                 break;
 
                             // ELT is a fetch only under the ELT code, with the decoded reply
-                            // written to returnURL.
+                            // written to outputFileName.
                             case "ELT":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :AEV (ELIGIBILITY ROSTER TEST MODE)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "ELT");
@@ -1407,13 +1407,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1438,13 +1438,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1464,11 +1464,11 @@ namespace QUATEZO.NET.EMDEON
                                 //=============================================
                                 break;
                             // GETELR fetches under the ELR code and writes the decoded reply to
-                            // returnURL.
+                            // outputFileName.
                             case "GETELR":
                                 //=============================================
                                 sf.SetStatusText1("MESSAGE TYPE :GET ELR (BATCH RECEIVE ELIG ROSTER PROD)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
                                 if (pa.testorProd)
                                 {
                                     oitsreturn = oITS.GetFile(pa.username, pa.password, "ELR");
@@ -1477,13 +1477,13 @@ namespace QUATEZO.NET.EMDEON
                                     {
                                         // Get File Success
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1508,13 +1508,13 @@ namespace QUATEZO.NET.EMDEON
                                     if (oitsreturn_prod.ErrorCode == 0)
                                     {
                                         logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                    returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                    outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                        if (File.Exists(returnURL))
+                                        if (File.Exists(outputFileName))
                                         {
-                                            File.Delete(returnURL);
+                                            File.Delete(outputFileName);
                                         }
-                                        using (FileStream fs = File.Create(returnURL))
+                                        using (FileStream fs = File.Create(outputFileName))
                                         {
                                             Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                             fs.Write(decodeString, 0, decodeString.Length);
@@ -1570,24 +1570,24 @@ namespace QUATEZO.NET.EMDEON
 
 
                             // GETPSO also goes only to production; the decoded reply is written to
-                            // returnURL.
+                            // outputFileName.
                             case "GETPSO":
                                 //=============================================
                                 sf.SetStatusText2("MESSAGE TYPE : PSO (BATCH CLAIM SCRUB)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
 
                                 oitsreturn_prod = oITS_Prod.GetFile(pa.username, pa.password, "PSO");
                                 logWrite.WriteLine("STATUSCODE=" + oitsreturn_prod.ErrorCode);
                                 if (oitsreturn_prod.ErrorCode == 0)
                                 {
                                     logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                    if (File.Exists(returnURL))
+                                    if (File.Exists(outputFileName))
                                     {
-                                        File.Delete(returnURL);
+                                        File.Delete(outputFileName);
                                     }
-                                    using (FileStream fs = File.Create(returnURL))
+                                    using (FileStream fs = File.Create(outputFileName))
                                     {
                                         Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                         fs.Write(decodeString, 0, decodeString.Length);
@@ -1643,20 +1643,20 @@ namespace QUATEZO.NET.EMDEON
                             case "GETPSS":
                                 //=============================================
                                 sf.SetStatusText2("MESSAGE TYPE : PSS (BATCH CLAIM SCRUB AND SUBMIT)");
-                                sf.SetStatusText2("Get File " + returnURL + ". Please wait...");
+                                sf.SetStatusText2("Get File " + outputFileName + ". Please wait...");
 
                                 oitsreturn_prod = oITS_Prod.GetFile(pa.username, pa.password, "PSS");
                                 logWrite.WriteLine("STATUSCODE=" + oitsreturn_prod.ErrorCode);
                                 if (oitsreturn_prod.ErrorCode == 0)
                                 {
                                     logWrite.WriteLine("Response Received with status: SUCCESS: \r\n\r\nReport downloaded as " +
-                                returnURL + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
+                                outputFileName + "\r\n\r\nSTATUSRESPONSE:" + oitsreturn_prod.Response);
 
-                                    if (File.Exists(returnURL))
+                                    if (File.Exists(outputFileName))
                                     {
-                                        File.Delete(returnURL);
+                                        File.Delete(outputFileName);
                                     }
-                                    using (FileStream fs = File.Create(returnURL))
+                                    using (FileStream fs = File.Create(outputFileName))
                                     {
                                         Byte[] decodeString = Convert.FromBase64String(oitsreturn_prod.Response);
                                         fs.Write(decodeString, 0, decodeString.Length);
