@@ -42,20 +42,20 @@ Namespace My
         ' standard path, which is created here.
         ServerPortArgumentInteger_OUT = 0
         LocalPortArgumentInteger_OUT = 0
-        For Each ArgumentInteger_LOCAL As String In CommandLineArgumentsReadOnlyCollectionString
+        For Each ArgumentString_LOCAL As String In CommandLineArgumentsReadOnlyCollectionString
 
           'Perform initial parse -  all vb arguments are prefixed with /
-          Dim KeyIndexInteger_LOCAL As Integer = ArgumentInteger_LOCAL.IndexOf(":")
+          Dim KeyIndexInteger_LOCAL As Integer = ArgumentString_LOCAL.IndexOf(":")
           Dim KeyString_LOCAL As String
           Dim ValueString_LOCAL As String
 
           ' Splits at the first colon only, so "/CONFIGFILE:C:\cfg\x.conf" keeps "C:\cfg\x.conf"
           ' as its value.
           If (KeyIndexInteger_LOCAL >= 0) Then
-            KeyString_LOCAL = ArgumentInteger_LOCAL.Substring(0, KeyIndexInteger_LOCAL)
-            ValueString_LOCAL = ArgumentInteger_LOCAL.Substring(KeyIndexInteger_LOCAL + 1)
+            KeyString_LOCAL = ArgumentString_LOCAL.Substring(0, KeyIndexInteger_LOCAL)
+            ValueString_LOCAL = ArgumentString_LOCAL.Substring(KeyIndexInteger_LOCAL + 1)
           Else
-            KeyString_LOCAL = ArgumentInteger_LOCAL
+            KeyString_LOCAL = ArgumentString_LOCAL
             ValueString_LOCAL = ""
           End If
 
