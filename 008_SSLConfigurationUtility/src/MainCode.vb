@@ -257,7 +257,7 @@ Module MainCode
             ConfigurationStringArray_LOCAL = Split(Expression:=ConfigurationLineString_LOCAL, Delimiter:=DELIMITER_SETTING_VALUE, Compare:=CompareMethod.Binary)
 
             'First check if this is really the setting we are looking for
-            If ConfigurationStringArray_LOCAL(0).Trim.ToUpper = SettingNameStringUpper_LOCAL Then
+            If ConfigurationStringArray_LOCAL(SETTING_INDEX_NAME).Trim.ToUpper = SettingNameStringUpper_LOCAL Then
 
               'Set a flag that indicates the setting was found
               SettingNameFound_LOCAL = True
@@ -266,13 +266,13 @@ Module MainCode
               If UBound(ConfigurationStringArray_LOCAL) >= 1 Then
 
                 'If it is, replace the setting value (keep it simple and don't support certs for multiple SSL endpoints)
-                ConfigurationStringArray_LOCAL(1) = SettingValueString_IN
+                ConfigurationStringArray_LOCAL(SETTING_INDEX_VALUE) = SettingValueString_IN
                 ConfigurationLineString_LOCAL = Strings.Join(SourceArray:=ConfigurationStringArray_LOCAL, Delimiter:=DELIMITER_SETTING_VALUE)
 
               Else
 
                 'Build the new setting value
-                ConfigurationLineString_LOCAL = ConfigurationStringArray_LOCAL(0) & DELIMITER_SETTING_VALUE & SettingValueString_IN
+                ConfigurationLineString_LOCAL = ConfigurationStringArray_LOCAL(SETTING_INDEX_NAME) & DELIMITER_SETTING_VALUE & SettingValueString_IN
 
               End If
 
@@ -291,18 +291,18 @@ Module MainCode
             ConfigurationStringArray_LOCAL = Split(Expression:=ConfigurationLineString_LOCAL, Delimiter:=DELIMITER_SETTING_VALUE, Compare:=CompareMethod.Binary)
 
             'First check if this is really the setting we are looking for
-            If ConfigurationStringArray_LOCAL(0).ToUpper.Trim = CertificateSettingNameString_LOCAL Then
+            If ConfigurationStringArray_LOCAL(SETTING_INDEX_NAME).ToUpper.Trim = CertificateSettingNameString_LOCAL Then
               If UBound(ConfigurationStringArray_LOCAL) >= 1 Then
-                If ConfigurationStringArray_LOCAL(1) <> "" Then
+                If ConfigurationStringArray_LOCAL(SETTING_INDEX_VALUE) <> "" Then
                   CertificateSettingFound_LOCAL = True
                 End If
               End If
             End If
 
             'Check if a key is already defined before the first section
-            If ConfigurationStringArray_LOCAL(0).ToUpper.Trim = KeySettingNameString_LOCAL Then
+            If ConfigurationStringArray_LOCAL(SETTING_INDEX_NAME).ToUpper.Trim = KeySettingNameString_LOCAL Then
               If UBound(ConfigurationStringArray_LOCAL) >= 1 Then
-                If ConfigurationStringArray_LOCAL(1) <> "" Then
+                If ConfigurationStringArray_LOCAL(SETTING_INDEX_VALUE) <> "" Then
                   KeySettingFound_LOCAL = True
                 End If
               End If
