@@ -203,8 +203,8 @@ Public Class Form
             Dim Path As String = ""
             ' For "C:\out\sig.gif" this gives 7, so Path is "C:\out\". With no backslash Path is
             ' empty and the check fails.
-            Dim ss As Integer = InStrRev(FilePathName, "\")
-            Path = Mid(FilePathName, 1, ss)
+            Dim LastBackslash As Integer = InStrRev(FilePathName, "\")
+            Path = Mid(FilePathName, 1, LastBackslash)
             If Directory.Exists(Path) Then ValidateFolder = True
         End If
     End Function
