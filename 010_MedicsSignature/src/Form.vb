@@ -269,10 +269,9 @@ Public Class Form
     Private Sub SaveToFile(ByVal IMG As Image, ByVal ImageFormat As System.Drawing.Imaging.ImageFormat, ByVal FileName As String)
         If String.IsNullOrEmpty(FileName) Then Exit Sub
         Try
-            Dim Normal As FileAttributes = FileAttributes.Normal
             ' FileMode.Create cannot overwrite a read-only file, so the attributes are reset
             ' first.
-            If File.Exists(FileName) Then IO.File.SetAttributes(FileName, Normal)
+            If File.Exists(FileName) Then IO.File.SetAttributes(FileName, FileAttributes.Normal)
             Using SfNetStrm As New FileStream(FileName, FileMode.Create, FileAccess.ReadWrite)
                 IMG.Save(SfNetStrm, ImageFormat)
             End Using
