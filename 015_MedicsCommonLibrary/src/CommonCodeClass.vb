@@ -402,9 +402,9 @@ Public Class CommonCodeClass
 
         ' The stored layout has red in the low byte, green in the second and blue in the third.
         ' For example &HFF80 gives red 128, green 255 and blue 0.
-        ColorRed = (ColorInteger_IN And &HFF) >> 0
-        ColorGreen = (ColorInteger_IN And &HFF00) >> 8
-        ColorBlue = (ColorInteger_IN And &HFF0000) >> &H10
+        ColorRed = (ColorInteger_IN And &HFF) >> SHIFT_RED
+        ColorGreen = (ColorInteger_IN And &HFF00) >> SHIFT_GREEN
+        ColorBlue = (ColorInteger_IN And &HFF0000) >> SHIFT_BLUE
 
         Return Color.FromArgb(ColorRed, ColorGreen, ColorBlue)
 
@@ -425,9 +425,9 @@ Public Class CommonCodeClass
         ColorGreen = CInt(ValueColor_IN.G)
         ColorBlue = CInt(ValueColor_IN.B)
 
-        ColorRed = ColorRed << 0
-        ColorGreen = ColorGreen << 8
-        ColorBlue = ColorBlue << &H10
+        ColorRed = ColorRed << SHIFT_RED
+        ColorGreen = ColorGreen << SHIFT_GREEN
+        ColorBlue = ColorBlue << SHIFT_BLUE
 
         ' Each channel sits in its own byte, so adding them gives the same result as Or. For
         ' example R=128, G=255, B=0 gives 128 + 65280 = 65408, and the highest possible value is
