@@ -182,7 +182,7 @@ Public Class CodeDescriptionClass
             ' Two slots, so the result is always code, delimiter, description, even when both are
             ' empty. A delimiter inside the code or description will split differently when read
             ' back by CodeParse.
-            ReDim OutStringA(1)
+            ReDim OutStringA(CODE_DESCRIPTION_SIZE)
             OutStringA(CODE_DESCRIPTION_0_CODE) = Code
             OutStringA(CODE_DESCRIPTION_1_DESCRIPTION) = Description
 
