@@ -124,12 +124,12 @@ Option Strict On
     ''' <summary>Returns the delimited string of all members</summary>
     Public Overloads Overrides Function ToString() As String
         ' Create an array size for all of the public internal classes:
-        Dim TempStringArray(2 - 1) As String
+        Dim TempStringArray(MESSAGE_SIZE) As String
 
         ' Populate the string array with each of the public internal class strings:
-        TempStringArray(0) = ApplicationInfo.ToString()
+        TempStringArray(MESSAGE_00_ApplicationInfo) = ApplicationInfo.ToString()
         ' Both members must be set here, and the part order must match the indices Parse reads.
-        TempStringArray(1) = TraceInfo.ToString()
+        TempStringArray(MESSAGE_01_TraceInfo) = TraceInfo.ToString()
 
         ' Join and re-return the result:
         ToString = ClassName & Join(TempStringArray, MESSAGE_DELIMITER)
@@ -143,25 +143,25 @@ Option Strict On
                 Split(DelimitedString_IN.Substring(CLASS_NAME.Length), MESSAGE_DELIMITER)
             Dim TempStringArrayMaxIndex As Integer = UBound(TempStringArray)
 
-            If TempStringArrayMaxIndex >= 0 Then
+            If TempStringArrayMaxIndex >= MESSAGE_00_ApplicationInfo Then
                 If ApplicationInfo IsNot Nothing Then
-                    ApplicationInfo.Parse(TempStringArray(0))
+                    ApplicationInfo.Parse(TempStringArray(MESSAGE_00_ApplicationInfo))
                 Else
-                    ApplicationInfo = New ApplicationInfoClass(TempStringArray(0))
+                    ApplicationInfo = New ApplicationInfoClass(TempStringArray(MESSAGE_00_ApplicationInfo))
                 End If
             Else
-                SetDefault(0)
+                SetDefault(MESSAGE_00_ApplicationInfo)
             End If
             ' A string with no MESSAGE_DELIMITER has no trace part, so the trace info is reset to its
             ' defaults.
-            If TempStringArrayMaxIndex >= 1 Then
+            If TempStringArrayMaxIndex >= MESSAGE_01_TraceInfo Then
                 If TraceInfo IsNot Nothing Then
-                    TraceInfo.Parse(TempStringArray(1), TraceIndex.MessageHeader)
+                    TraceInfo.Parse(TempStringArray(MESSAGE_01_TraceInfo), TraceIndex.MessageHeader)
                 Else
-                    TraceInfo = New TraceInfoClass(TempStringArray(1))
+                    TraceInfo = New TraceInfoClass(TempStringArray(MESSAGE_01_TraceInfo))
                 End If
             Else
-                SetDefault(1)
+                SetDefault(MESSAGE_01_TraceInfo)
             End If
 
         End If
