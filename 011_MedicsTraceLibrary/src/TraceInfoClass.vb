@@ -227,11 +227,10 @@ Public Class TraceInfoClass
     ''' only the method remains.
     ''' </summary>
     Private Shared Function FormattedSourceLineInfo(ByVal StackFrame_IN As System.Diagnostics.StackFrame) As String
-        Dim methodFrame = StackFrame_IN
-        Dim fileNameString As String = methodFrame.GetFileName()
-        Dim methodNameString As String = methodFrame.GetMethod().Name
-        Dim lineNumberInteger As Integer = methodFrame.GetFileLineNumber()
-        Dim columnNumberInteger As Integer = methodFrame.GetFileColumnNumber()
+        Dim fileNameString As String = StackFrame_IN.GetFileName()
+        Dim methodNameString As String = StackFrame_IN.GetMethod().Name
+        Dim lineNumberInteger As Integer = StackFrame_IN.GetFileLineNumber()
+        Dim columnNumberInteger As Integer = StackFrame_IN.GetFileColumnNumber()
         Dim infoBuilder As New StringBuilder
         ' A Nothing file name compares equal to "" in Visual Basic, so it is skipped here as well.
         If fileNameString <> "" Then
