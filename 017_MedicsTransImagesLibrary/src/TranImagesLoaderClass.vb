@@ -400,7 +400,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
             If SingleImageBinaryByteArray(0) = 124 AndAlso SingleImageBinaryByteArray(1) = 79 AndAlso SingleImageBinaryByteArray(2) = 75 AndAlso SingleImageBinaryByteArray(3) = 124 AndAlso SingleImageBinaryByteArray(4) = 124 Then
 
                 'add all except for the header
-                ImageLength += SingleImageBinaryByteArray.Length - 5
+                ImageLength += SingleImageBinaryByteArray.Length - DATABASE_ROW_STATUS_LENGTH
 
             End If
 
@@ -418,11 +418,11 @@ Imports MedicsCommonLibrary.CommonCodeClass
             If SingleImageBinaryByteArray(0) = 124 AndAlso SingleImageBinaryByteArray(1) = 79 AndAlso SingleImageBinaryByteArray(2) = 75 AndAlso SingleImageBinaryByteArray(3) = 124 AndAlso SingleImageBinaryByteArray(4) = 124 Then
 
                 'a normal message
-                CurrentMessageLength = SingleImageBinaryByteArray.Length - 5
+                CurrentMessageLength = SingleImageBinaryByteArray.Length - DATABASE_ROW_STATUS_LENGTH
 
                 ' each "|OK||" packet gives everything after its 5-byte header, e.g. packets of
                 ' 1005 and 505 bytes give 1000 + 500 = 1500 image bytes
-                Array.ConstrainedCopy(SingleImageBinaryByteArray, 5, CompleteImageByteArray, CurrentByteIndex, CurrentMessageLength)
+                Array.ConstrainedCopy(SingleImageBinaryByteArray, DATABASE_ROW_STATUS_LENGTH, CompleteImageByteArray, CurrentByteIndex, CurrentMessageLength)
 
                 'increment the index
                 CurrentByteIndex += CurrentMessageLength
