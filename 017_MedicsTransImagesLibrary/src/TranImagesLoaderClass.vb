@@ -266,7 +266,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
 
         'get a list of the images on the local server
         Dim ImageFileNameStringArray() As String
-        Dim ImageFolderNameString As String
+        Dim ImageFileNameString As String
         Dim CurrentImageFileNameString As String
         Dim OutputDictionary As Dictionary(Of String, FileSizeClass)
 
@@ -288,12 +288,12 @@ Imports MedicsCommonLibrary.CommonCodeClass
 
         For Each CurrentImageFileNameString In ImageFileNameStringArray
 
-            ImageFolderNameString = Path.GetFileName(CurrentImageFileNameString)
+            ImageFileNameString = Path.GetFileName(CurrentImageFileNameString)
 
             ' keys are bare file names, matched against the server keys with the dictionary's
             ' default case-sensitive comparer, so "A.JPG" and "a.jpg" count as different files
-            If ImageFolderNameString <> "" AndAlso Not OutputDictionary.ContainsKey(ImageFolderNameString) Then
-                OutputDictionary.Add(ImageFolderNameString, New FileSizeClass(FolderName, ImageFolderNameString))
+            If ImageFileNameString <> "" AndAlso Not OutputDictionary.ContainsKey(ImageFileNameString) Then
+                OutputDictionary.Add(ImageFileNameString, New FileSizeClass(FolderName, ImageFileNameString))
             End If
 
         Next
