@@ -266,7 +266,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
 
         'get a list of the images on the local server
         Dim ImageFileNameStringArray() As String
-        Dim ImageFolderNameString As String
+        Dim ImageFileNameString As String
         Dim CurrentImageFileNameString As String
         Dim OutputDictionary As Dictionary(Of String, FileSizeClass)
 
@@ -288,12 +288,12 @@ Imports MedicsCommonLibrary.CommonCodeClass
 
         For Each CurrentImageFileNameString In ImageFileNameStringArray
 
-            ImageFolderNameString = Path.GetFileName(CurrentImageFileNameString)
+            ImageFileNameString = Path.GetFileName(CurrentImageFileNameString)
 
             ' keys are bare file names, matched against the server keys with the dictionary's
             ' default case-sensitive comparer, so "A.JPG" and "a.jpg" count as different files
-            If ImageFolderNameString <> "" AndAlso Not OutputDictionary.ContainsKey(ImageFolderNameString) Then
-                OutputDictionary.Add(ImageFolderNameString, New FileSizeClass(FolderName, ImageFolderNameString))
+            If ImageFileNameString <> "" AndAlso Not OutputDictionary.ContainsKey(ImageFileNameString) Then
+                OutputDictionary.Add(ImageFileNameString, New FileSizeClass(FolderName, ImageFileNameString))
             End If
 
         Next
@@ -400,7 +400,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
             If SingleImageBinaryByteArray(0) = 124 AndAlso SingleImageBinaryByteArray(1) = 79 AndAlso SingleImageBinaryByteArray(2) = 75 AndAlso SingleImageBinaryByteArray(3) = 124 AndAlso SingleImageBinaryByteArray(4) = 124 Then
 
                 'add all except for the header
-                ImageLength += SingleImageBinaryByteArray.Length - 5
+                ImageLength += SingleImageBinaryByteArray.Length - DATABASE_ROW_STATUS_LENGTH
 
             End If
 
@@ -418,11 +418,11 @@ Imports MedicsCommonLibrary.CommonCodeClass
             If SingleImageBinaryByteArray(0) = 124 AndAlso SingleImageBinaryByteArray(1) = 79 AndAlso SingleImageBinaryByteArray(2) = 75 AndAlso SingleImageBinaryByteArray(3) = 124 AndAlso SingleImageBinaryByteArray(4) = 124 Then
 
                 'a normal message
-                CurrentMessageLength = SingleImageBinaryByteArray.Length - 5
+                CurrentMessageLength = SingleImageBinaryByteArray.Length - DATABASE_ROW_STATUS_LENGTH
 
                 ' each "|OK||" packet gives everything after its 5-byte header, e.g. packets of
                 ' 1005 and 505 bytes give 1000 + 500 = 1500 image bytes
-                Array.ConstrainedCopy(SingleImageBinaryByteArray, 5, CompleteImageByteArray, CurrentByteIndex, CurrentMessageLength)
+                Array.ConstrainedCopy(SingleImageBinaryByteArray, DATABASE_ROW_STATUS_LENGTH, CompleteImageByteArray, CurrentByteIndex, CurrentMessageLength)
 
                 'increment the index
                 CurrentByteIndex += CurrentMessageLength
