@@ -174,13 +174,12 @@ namespace Quatezo.CreditCardProcess
 				// DisplayCardNo then shows "<????>".
 				if (value.Length >= 4)
 				{
-					string str = value;
-					string str1 = str;
-					if (str.Length > 4)
+					string lastFour = value;
+					if (value.Length > 4)
 					{
-						str1 = str.Remove(0, str.Length - 4);
+						lastFour = value.Remove(0, value.Length - 4);
 					}
-					_sDisplayNumber = str1;
+					_sDisplayNumber = lastFour;
 				}
 				else
 				{
