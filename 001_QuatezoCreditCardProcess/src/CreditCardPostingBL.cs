@@ -233,7 +233,7 @@ namespace Quatezo.CreditCardProcess
 			}
 			else
 			{
-				dApp = (ICreditCard)new PremierCreditCardApplication(this.EliteDatabase, Entity, _useComm, _premcomm);
+				dApp = new PremierCreditCardApplication(this.EliteDatabase, Entity, _useComm, _premcomm);
 			}
 			
 			try

@@ -352,7 +352,7 @@ namespace Quatezo.CreditCardProcess
                         try
                         {
                             conn.Open();
-                            int recAffected = (int)thisCommand.ExecuteNonQuery();
+                            int recAffected = thisCommand.ExecuteNonQuery();
                             retval = recAffected != 0;
                             InternalId = (int)thisCommand.Parameters["InternalId"].Value;
                         }
