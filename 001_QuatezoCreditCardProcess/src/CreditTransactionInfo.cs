@@ -538,9 +538,7 @@ namespace Quatezo.CreditCardProcess
                 {
                     throw new InvalidRecordException("Please enter the patient's account number which is required");
                 }
-                decimal val = Amount;
-
-                if (val.CompareTo(0) == 0)
+                if (Amount.CompareTo(0) == 0)
                 {
                     throw new InvalidRecordException("Amount is required");
                 }
