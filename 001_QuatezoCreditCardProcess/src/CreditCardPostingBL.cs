@@ -695,16 +695,16 @@ namespace Quatezo.CreditCardProcess
 			{
 				try
 				{
-                    PremierCommDataManager.OperationType o;
+                    PremierCommDataManager.OperationType operation;
 					if (isVoidableTransList)
 					{
-						o = PremierCommDataManager.OperationType.DT_CCVOIDABLETRANS;
+						operation = PremierCommDataManager.OperationType.DT_CCVOIDABLETRANS;
 					}
 					else
 					{
-						o =	PremierCommDataManager.OperationType.DT_CCREFUNDABLETRANS;
+						operation =	PremierCommDataManager.OperationType.DT_CCREFUNDABLETRANS;
 					}
-					dt = PremierCommDataManager.CommGetDataAsDataTable(o,_premcomm,string.Empty,commparams);
+					dt = PremierCommDataManager.CommGetDataAsDataTable(operation,_premcomm,string.Empty,commparams);
 				}
 				catch (Exception ex)
 				{
