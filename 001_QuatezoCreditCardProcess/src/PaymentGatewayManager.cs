@@ -234,10 +234,10 @@ namespace Quatezo.CreditCardProcess
                                     // Objects loaded on this path are built without the
                                     // communication server, so their saves always go straight to
                                     // the database.
-                                    PaymentGatewayInfo _paymates = new PaymentGatewayInfo(_gatewayTableName);
-                                    _paymates.LoadRecordFromReader(cdr1);
-                                    _paymates.Database = Database;
-                                    _gatewayList.DataSource.Add(_paymates);
+                                    PaymentGatewayInfo pginfo = new PaymentGatewayInfo(_gatewayTableName);
+                                    pginfo.LoadRecordFromReader(cdr1);
+                                    pginfo.Database = Database;
+                                    _gatewayList.DataSource.Add(pginfo);
                                 }
                                 cdr1.Close();
                             }
