@@ -226,10 +226,10 @@ namespace Quatezo.CreditCardProcess
                         {
                             connection.Open();
 
-                            int infoId = command.ExecuteNonQuery();
+                            int saveRetVal = command.ExecuteNonQuery();
                             // A zero from ExecuteNonQuery is treated as not saved. The output Id
                             // is still read and stored.
-                            result = infoId == 0 ? false : true;
+                            result = saveRetVal == 0 ? false : true;
 
                             //Remember this returned transaction Id
                             src.DBInternalId = (int)(command.Parameters["Id"].Value);
