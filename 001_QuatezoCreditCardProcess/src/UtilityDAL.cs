@@ -24,7 +24,7 @@ namespace Quatezo.CreditCardProcess
 			{
 				throw new ArgumentNullException("DbConnection");
 			}
-			bool isAccountType = false;
+			bool isAccount = false;
 
 			using (CacheCommand adapterCommand = DbConnection.CreateCommand())
 			{
@@ -39,7 +39,7 @@ namespace Quatezo.CreditCardProcess
 					// The account counts as existing when the procedure reports a nonzero result.
 					// Zero means it was not found.
 					int ret = adapterCommand.ExecuteNonQuery();
-					isAccountType = (ret == 0) ? false : true;
+					isAccount = (ret == 0) ? false : true;
 				}
 				catch (CacheException cacex)
 				{
@@ -55,7 +55,7 @@ namespace Quatezo.CreditCardProcess
 					DbConnection.Close();
 				}
 			}
-			return isAccountType;
+			return isAccount;
 		}
 		 
 		public static bool IsAccountExist(string acct, PremierCommServer premcomm)
