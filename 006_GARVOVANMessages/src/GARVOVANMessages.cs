@@ -186,8 +186,7 @@ namespace GARVOVANMessages
         {
             if (txt.Length >= token.Length)
             {
-                string val = txt.Substring(token.Length);
-                return val;
+                return txt.Substring(token.Length);
             }
 
             return String.Empty;
@@ -549,8 +548,6 @@ namespace GARVOVANMessages
                                        "; params: " + req.Parameters);
             }
 
-            MessageResponse resp = null;
-
             MessageUpdates wu = new MessageUpdates();
             if (!String.IsNullOrEmpty(URL))
             {
@@ -558,9 +555,7 @@ namespace GARVOVANMessages
             }
 
 
-            resp = wu.GetLatestMessage(req);
-
-            return resp;
+            return wu.GetLatestMessage(req);
 
         }
 
@@ -764,9 +759,7 @@ namespace GARVOVANMessages
                 req.ID = "";
                 req.Comments = txtRequestComments.Text;
 
-                string prms = string.Empty;
-                prms = BuildParamsJsn();
-                req.Parameters = prms;
+                req.Parameters = BuildParamsJsn();
 
 
 
