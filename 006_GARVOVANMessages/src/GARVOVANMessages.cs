@@ -16,12 +16,12 @@ namespace GARVOVANMessages
 
         void LogError(string msg)
         {
-            string txt = @DateTime.Now.ToString("MM/dd/yyyy hh:mm:ss:fff tt") + "  | ERR |  " + @msg;
+            string txt = DateTime.Now.ToString("MM/dd/yyyy hh:mm:ss:fff tt") + "  | ERR |  " + msg;
             System.Diagnostics.Trace.WriteLine(txt);
         }
         void LogMessage(string msg)
         {
-            string txt = @DateTime.Now.ToString("MM/dd/yyyy hh:mm:ss:fff tt") + "  |  " + @msg;
+            string txt = DateTime.Now.ToString("MM/dd/yyyy hh:mm:ss:fff tt") + "  |  " + msg;
             System.Diagnostics.Trace.WriteLine(txt);
         }
 
