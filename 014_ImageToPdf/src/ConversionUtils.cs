@@ -177,9 +177,7 @@ namespace ImageToPdf
                                     part.Close();
                                 }
                             
-                                string fileprefix = lastfile;
-
-                                string path = lastpath + "\\" + fileprefix + "_" + (pb + 1).ToString() + ".pdf";
+                                string path = lastpath + "\\" + lastfile + "_" + (pb + 1).ToString() + ".pdf";
                                 outputs += path + "|";
                                 document = new Document(iTextSharp.text.PageSize.A4, 25.4f, 25.4f, 25.4f, 25.4f);
                                 try
@@ -256,10 +254,9 @@ namespace ImageToPdf
                                 }
                                 
                             }
-                            iTextSharp.text.Image image = i;
                             try
                             {
-                                document.Add(image);
+                                document.Add(i);
                             }
                             catch(Exception ex)
                             {
@@ -433,8 +430,7 @@ namespace ImageToPdf
 
 
                     }
-                    iTextSharp.text.Image image = i;
-                    document.Add(image);
+                    document.Add(i);
                     img2.Dispose();
 
                 }
@@ -463,10 +459,9 @@ namespace ImageToPdf
 
 
             System.IO.FileInfo f = new System.IO.FileInfo(filename);
-            string x = f.Extension;
             // The match ignores case. Unknown extensions fall back to Bmp, which is then used to
             // re-encode frames.
-            switch (x.ToLower())
+            switch (f.Extension.ToLower())
             {
                 case ".bmp":
                     frmt = ImageFormat.Bmp;
