@@ -340,10 +340,10 @@ namespace ImageToPdf
         {
             try
             {
-                int testint2 = 0;
+                int numPages = 0;
                 // TryParse leaves 0 on empty or non-numeric text, which means no split.
-                int.TryParse(txtNumPages.Text, out testint2);
-                UtilsRef.SplitNumPages = testint2;
+                int.TryParse(txtNumPages.Text, out numPages);
+                UtilsRef.SplitNumPages = numPages;
                 // The checkbox states the opposite of RotateToFit.
                 UtilsRef.RotateToFit = !chkDoNotRotate.Checked;
                 System.Windows.Forms.OpenFileDialog dlg = new System.Windows.Forms.OpenFileDialog();
@@ -409,11 +409,11 @@ namespace ImageToPdf
         {
             if (UtilsRef.tiffimages == null)
                 return;
-            Image test = UtilsRef.tiffimages[pointer];
-            imageBox.BackgroundImage = test;
+            Image page = UtilsRef.tiffimages[pointer];
+            imageBox.BackgroundImage = page;
             imageBox.BackgroundImageLayout = ImageLayout.None;
-            imageBox.Width = test.Width;
-            imageBox.Height = test.Height;
+            imageBox.Width = page.Width;
+            imageBox.Height = page.Height;
             imageBox.Image = null;
             lblPage.Text = (pointer+1).ToString();
             lblNumPages.Text = (UtilsRef.tiffimages.Length).ToString();
@@ -425,12 +425,12 @@ namespace ImageToPdf
         {
             if (UtilsRef.tiffimages == null)
                 return;
-            Image test = UtilsRef.tiffimages[pointer];
-            imageBox.Image = test;
+            Image page = UtilsRef.tiffimages[pointer];
+            imageBox.Image = page;
             // The zoom is a percentage, so a 1000 pixel wide page at 150 is shown 1500 pixels
             // wide.
-            imageBox.Width = (int)Math.Round(test.Width * GetZoomFactor() / 100);
-            imageBox.Height = (int)Math.Round(test.Height * GetZoomFactor() / 100);
+            imageBox.Width = (int)Math.Round(page.Width * GetZoomFactor() / 100);
+            imageBox.Height = (int)Math.Round(page.Height * GetZoomFactor() / 100);
             imageBox.SizeMode = PictureBoxSizeMode.StretchImage;
             lblPage.Text = (pointer + 1).ToString();
             lblMode.Text = "Z";
@@ -516,9 +516,9 @@ namespace ImageToPdf
         {
             try
             {
-                int testint2 = 0;
-                int.TryParse(txtNumPages.Text, out testint2);
-                UtilsRef.SplitNumPages = testint2;
+                int numPages = 0;
+                int.TryParse(txtNumPages.Text, out numPages);
+                UtilsRef.SplitNumPages = numPages;
                 UtilsRef.RotateToFit = !chkDoNotRotate.Checked;
                 string results = "";
                 // Converts the file last loaded for preview, using the options read just above.
