@@ -968,11 +968,11 @@ Imports System.Reflection
                 'Build logon string
                 Dim LogonString As String        'Completed logon string 
                 Dim LogonData As String        'Response data
-                Dim InvokeString As String        'Connection handle
-                Dim Parameters As String        'Parameters
-                Dim UpdateFilename As String        'First response element
-                Dim TerminalType As String        'Add handle response
-                Dim ServerActive As String  'User count response
+                Dim ConnectionHandleString As String        'Connection handle
+                Dim AddHandleString As String        'Parameters
+                Dim LogonInfoString As String        'First response element
+                Dim AddHandleData As String        'Add handle response
+                Dim UserCountString As String  'User count response
 
                 'Set username, password, entity, port, version #
                 LogonString = "|GETP|USERCODE|" & UsernameString_IN & vbTab & PasswordString_IN & vbTab & EntityString_IN & vbTab & ProductCodeString_IN & ApplicationInfoF.ApplicationVersion.ToString & "|" & ListenerPort.ToString & "|" & ClientVersionString
@@ -982,19 +982,19 @@ Imports System.Reflection
                 LogonData = GetDataString(LogonString)
 
                 'Split string
-                UpdateFilename = CommonCodeClass.StringElement(LogonData, "|", 0)
+                LogonInfoString = CommonCodeClass.StringElement(LogonData, "|", 0)
 
                 'Check logon string
-                If UpdateFilename <> "" Then
+                If LogonInfoString <> "" Then
 
-                    InvokeString = CommonCodeClass.StringElement(UpdateFilename, ":", 0)     'Connection handle
+                    ConnectionHandleString = CommonCodeClass.StringElement(LogonInfoString, ":", 0)     'Connection handle
 
                     'Check for numeric
-                    If IsNumeric(InvokeString) Then
+                    If IsNumeric(ConnectionHandleString) Then
 
-                        ServerActive = CommonCodeClass.StringElement(UpdateFilename, ":", 13)     'User count response
+                        UserCountString = CommonCodeClass.StringElement(LogonInfoString, ":", 13)     'User count response
 
-                        Select Case ServerActive
+                        Select Case UserCountString
 
                             'Check count
                             Case "USERCNT-0"
@@ -1003,8 +1003,8 @@ Imports System.Reflection
                                 If AddLogonHandleBoolean_IN Then
 
                                     'Add logon handle
-                                    Parameters = "|SET|ADDHNDL|"
-                                    TerminalType = GetDataString(Parameters)
+                                    AddHandleString = "|SET|ADDHNDL|"
+                                    AddHandleData = GetDataString(AddHandleString)
                                     .LogonSuccess = True
 
                                 Else
@@ -1040,17 +1040,17 @@ Imports System.Reflection
                         If .LogonSuccess Then
 
                             'Yes - store and split
-                            ServerConnectionHandleStringPM = InvokeString        'Connection handle
-                            .TelnetUsername = CommonCodeClass.StringElement(UpdateFilename, ":", 1)     'Telnet username
-                            .TelnetPassword = CommonCodeClass.StringElement(UpdateFilename, ":", 2)     'Telnet password
-                            .License = CommonCodeClass.StringElement(UpdateFilename, ":", 3)     'License
-                            .ServerOS = CommonCodeClass.StringElement(UpdateFilename, ":", 6)     'GT.M vs. Cache'
-                            .InvokeCommunication = CommonCodeClass.StringElement(UpdateFilename, ":", 5)     'Invoke communication
+                            ServerConnectionHandleStringPM = ConnectionHandleString        'Connection handle
+                            .TelnetUsername = CommonCodeClass.StringElement(LogonInfoString, ":", 1)     'Telnet username
+                            .TelnetPassword = CommonCodeClass.StringElement(LogonInfoString, ":", 2)     'Telnet password
+                            .License = CommonCodeClass.StringElement(LogonInfoString, ":", 3)     'License
+                            .ServerOS = CommonCodeClass.StringElement(LogonInfoString, ":", 6)     'GT.M vs. Cache'
+                            .InvokeCommunication = CommonCodeClass.StringElement(LogonInfoString, ":", 5)     'Invoke communication
                             .LogonMessage = CommonCodeClass.StringElement(LogonData, "|", 1)
                             .UpdateFilename = CommonCodeClass.StringElement(LogonData, "|", 2)
 
                             'Format server version
-                            Dim ServerVersionString As String = CommonCodeClass.StringElement(UpdateFilename, ":", 4)        'Server version string
+                            Dim ServerVersionString As String = CommonCodeClass.StringElement(LogonInfoString, ":", 4)        'Server version string
                             ServerVersionString = Replace(ServerVersionString, "SERVER=", "", 1, 1, CompareMethod.Text)
                             ServerVersionString = Replace(ServerVersionString, "æ", ":")
                             .ServerVersion = ServerVersionString
