@@ -2762,24 +2762,24 @@ Imports System.Reflection
         If PersistState Then
 
             'Normal communication - see if type already chosen
-            RequestType = RequestString_IN.ToUpper.Substring(0, 5)
+            RequestType = RequestString_IN.ToUpper.Substring(0, COMMAND_LENGTH_NOPERSIST)
 
             'Check for no persistent state
             Select Case RequestType
                 Case "|GET|"
 
                     'Is get
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|GETP|" & RequestString_IN.Substring(5)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|GETP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case "|POS|"
 
                     'Is post
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|POSP|" & RequestString_IN.Substring(5)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|POSP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case "|SET|"
 
                     'Is set
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|SETP|" & RequestString_IN.Substring(5)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|SETP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case Else
 
@@ -2793,24 +2793,24 @@ Imports System.Reflection
 
             'Client does not require persistent state
             'Check for persistent state
-            RequestType = RequestString_IN.ToUpper.Substring(0, 6)
+            RequestType = RequestString_IN.ToUpper.Substring(0, COMMAND_LENGTH_PERSIST)
 
             'Check for persistent state
             Select Case RequestType
                 Case "|GETP|"
 
                     'Is get - convert
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|GET|" & RequestString_IN.Substring(6)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|GET|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case "|POSP|"
 
                     'Is post - convert
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|POS|" & RequestString_IN.Substring(6)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|POS|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case "|SETP|"
 
                     'Is set - convert
-                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|SET|" & RequestString_IN.Substring(6)
+                    Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN & vbTab & ApplicationInfoF.ClientEntity & "|SET|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case Else
 
@@ -2833,7 +2833,7 @@ Imports System.Reflection
         If PersistState Then
 
             'Normal communication - see if type already chosen
-            RequestType = RequestString_IN.ToUpper.Substring(0, 5)
+            RequestType = RequestString_IN.ToUpper.Substring(0, COMMAND_LENGTH_NOPERSIST)
 
             'Check for no persistent state
             Select Case RequestType
@@ -2842,21 +2842,21 @@ Imports System.Reflection
                     'Is get
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|GETP|" & RequestString_IN.Substring(5)
+                            "|GETP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case "|POS|"
 
                     'Is post
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|POSP|" & RequestString_IN.Substring(5)
+                            "|POSP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case "|SET|"
 
                     'Is set
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|SETP|" & RequestString_IN.Substring(5)
+                            "|SETP|" & RequestString_IN.Substring(COMMAND_LENGTH_NOPERSIST)
 
                 Case Else
 
@@ -2872,7 +2872,7 @@ Imports System.Reflection
 
             'Client does not require persistent state
             'Check for persistent state
-            RequestType = RequestString_IN.ToUpper.Substring(0, 6)
+            RequestType = RequestString_IN.ToUpper.Substring(0, COMMAND_LENGTH_PERSIST)
 
             'Check for persistent state
             Select Case RequestType
@@ -2881,21 +2881,21 @@ Imports System.Reflection
                     'Is get - convert
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|GET|" & RequestString_IN.Substring(6)
+                            "|GET|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case "|POSP|"
 
                     'Is post - convert
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|POS|" & RequestString_IN.Substring(6)
+                            "|POS|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case "|SETP|"
 
                     'Is set - convert
                     Return ApplicationInfoF.ClientUsername & vbTab & RequestHandleString_IN &
                         "/" & WindowHandleString & vbTab & ApplicationInfoF.ClientEntity &
-                            "|SET|" & RequestString_IN.Substring(6)
+                            "|SET|" & RequestString_IN.Substring(COMMAND_LENGTH_PERSIST)
 
                 Case Else
 
