@@ -1148,7 +1148,7 @@ Imports System.Reflection
 
         'Send text to server, then continue receiving until all is received
         Dim ReceiveString As String = ""        'Full string to return
-        Dim ReceiveBooleanM As Boolean = False        'Reconnect needed
+        Dim ReconnectBooleanM As Boolean = False        'Reconnect needed
         Dim SendLastRetryBoolean As Boolean = False        'Last send was retry
         Dim ReceiveLastRetryBoolean As Boolean = False        'Last receive was retry
 
@@ -1160,7 +1160,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     'Yes - resend
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 301, "Reconnecting")
@@ -1172,7 +1172,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                 End If 'Check for reconnect needed on previous pass
 
@@ -1263,7 +1263,7 @@ Imports System.Reflection
                 'Check for broken connection
                 'Server currently reconnects automatically - retried once, as a network failure
                 If SendLastRetryBoolean Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -1279,7 +1279,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     SendLastRetryBoolean = True
@@ -1299,7 +1299,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
@@ -1376,7 +1376,7 @@ Imports System.Reflection
 
         'Send text to server, then continue receiving until all is received
         Dim ReceiveBufferByteA(-1) As Byte        'Full byte array minus ending |END| to return
-        Dim ReceiveBooleanM As Boolean = False        'Reconnect needed
+        Dim ReconnectBooleanM As Boolean = False        'Reconnect needed
         Dim SendLastRetryBoolean As Boolean = False        'Last send was retry
         Dim ReceiveLastRetryBoolean As Boolean = False        'Last receive was retry
 
@@ -1388,7 +1388,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     ServerDisconnect()
 
@@ -1396,7 +1396,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                 End If 'Check for reconnect needed on previous pass
 
@@ -1479,7 +1479,7 @@ Imports System.Reflection
                 'Check for broken connection
                 'Server currently reconnects automatically - retried once, as a network failure
                 If SendLastRetryBoolean Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -1495,7 +1495,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     SendLastRetryBoolean = True
@@ -1515,7 +1515,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
@@ -1647,7 +1647,7 @@ Imports System.Reflection
 
         'Send text to server, then continue receiving until all is received
         Dim ReceiveString As String = ""        'Full string to return
-        Dim ReceiveBooleanM As Boolean = False        'Reconnect needed
+        Dim ReconnectBooleanM As Boolean = False        'Reconnect needed
         Dim SendLastRetryBoolean As Boolean = False        'Last send was retry
         Dim ReceiveLastRetryBoolean As Boolean = False        'Last receive was retry
         Dim BinaryParameterCounterInteger As Integer = 0        '# of parameters send
@@ -1692,11 +1692,11 @@ Imports System.Reflection
                 Try
 
                     'Check if need to reconnect
-                    If ReceiveBooleanM Then
+                    If ReconnectBooleanM Then
 
                         ServerDisconnect()
                         ServerConnect()
-                        ReceiveBooleanM = False
+                        ReconnectBooleanM = False
 
                     End If 'Check if need to reconnect
 
@@ -1777,7 +1777,7 @@ Imports System.Reflection
                     'Check for broken connection
                     'Server currently reconnects automatically - retried once, as a network failure
                     If SendLastRetryBoolean Then Throw
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
                     SendLastRetryBoolean = True
 
                 Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -1793,7 +1793,7 @@ Imports System.Reflection
                     Else
 
                         'First retry - set next flag
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                         'Was a retry
                         SendLastRetryBoolean = True
@@ -1813,7 +1813,7 @@ Imports System.Reflection
                         Case SocketError.ConnectionAborted
 
                             'Reconnect before resent
-                            ReceiveBooleanM = True
+                            ReconnectBooleanM = True
 
                         Case Else
 
@@ -1868,11 +1868,11 @@ Imports System.Reflection
                 Try
 
                     'Check if need to reconnect
-                    If ReceiveBooleanM Then
+                    If ReconnectBooleanM Then
 
                         ServerDisconnect()
                         ServerConnect()
-                        ReceiveBooleanM = False
+                        ReconnectBooleanM = False
 
                     End If 'Check if need to reconnect
 
@@ -1954,7 +1954,7 @@ Imports System.Reflection
                     'Check for broken connection
                     'Server currently reconnects automatically - retried once, as a network failure
                     If SendLastRetryBoolean Then Throw
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
                     SendLastRetryBoolean = True
 
                 Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -1970,7 +1970,7 @@ Imports System.Reflection
                     Else
 
                         'First retry - set next flag
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                         'Was a retry
                         SendLastRetryBoolean = True
@@ -1990,7 +1990,7 @@ Imports System.Reflection
                         Case SocketError.ConnectionAborted
 
                             'Reconnect before resent
-                            ReceiveBooleanM = True
+                            ReconnectBooleanM = True
 
                         Case Else
 
@@ -2064,7 +2064,7 @@ Imports System.Reflection
         Dim ReceiveString As String = ""
         Dim RowCounterInteger As Integer = -1        'Row counter
         Dim SendFirstTimeBoolean As Boolean = True        'First time to send
-        Dim ReceiveBooleanM As Boolean = False        'Reconnect needed
+        Dim ReconnectBooleanM As Boolean = False        'Reconnect needed
         Dim SendLastRetryBoolean As Boolean = False        'Last send was retry
 
         'Stores output
@@ -2077,7 +2077,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     'Yes - resend
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 601, "Reconnecting")
@@ -2089,7 +2089,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                     'Ensure 1 send
                     SendFirstTimeBoolean = True
@@ -2142,7 +2142,7 @@ Imports System.Reflection
 
                 'Check for broken connection - retried once, as a network failure
                 If SendLastRetryBoolean Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -2158,7 +2158,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     SendLastRetryBoolean = True
@@ -2173,7 +2173,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
@@ -2239,7 +2239,7 @@ Imports System.Reflection
         Dim ReceiveReturnByteA(-1) As Byte
         Dim RowCounterInteger As Integer = -1        'Row counter
         Dim SendFirstTimeBoolean As Boolean = True        'First time to send
-        Dim ReceiveBooleanM As Boolean = False        'Reconnect needed
+        Dim ReconnectBooleanM As Boolean = False        'Reconnect needed
         Dim SendLastRetryBoolean As Boolean = False        'Last send was retry
 
         'Stores output
@@ -2253,7 +2253,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     'Yes - resend
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 701, "Reconnecting")
@@ -2265,7 +2265,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                     'Ensure 1 send
                     SendFirstTimeBoolean = True
@@ -2321,7 +2321,7 @@ Imports System.Reflection
 
                 'Check for broken connection - retried once, as a network failure
                 If SendLastRetryBoolean Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 SendLastRetryBoolean = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -2337,7 +2337,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     SendLastRetryBoolean = True
@@ -2352,7 +2352,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
@@ -2418,7 +2418,7 @@ Imports System.Reflection
         ServerConnect()
 
         Dim ResendOnReconnectBooleanM As Boolean = True        'First time to send flag
-        Dim ReceiveBooleanM As Boolean = False 'reconnection flag
+        Dim ReconnectBooleanM As Boolean = False 'reconnection flag
         Dim ReceiveRetryBooleanM As Boolean = False        'Last receive was retry
 
         Dim ReceiveWindowHandleString As String = ""        'Connection handle
@@ -2431,7 +2431,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     'Yes - resend
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 801, "Reconnecting")
@@ -2443,7 +2443,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                     'Ensure 1 send
                     ResendOnReconnectBooleanM = True
@@ -2497,7 +2497,7 @@ Imports System.Reflection
 
                 'Check for broken connection - retried once, as a network failure
                 If ReceiveRetryBooleanM Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 ReceiveRetryBooleanM = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -2513,7 +2513,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     ReceiveRetryBooleanM = True
@@ -2528,7 +2528,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
@@ -2591,7 +2591,7 @@ Imports System.Reflection
         'Send text to server, then continue receiving until all is received
         ServerConnect()
         Dim ResendOnReconnectBoolean As Boolean = True        'First time to send flag
-        Dim ReceiveBooleanM As Boolean = False        'reconnection flag
+        Dim ReconnectBooleanM As Boolean = False        'reconnection flag
         Dim ReceiveRetryBooleanM As Boolean = False        'Last receive was retry
 
         Dim ReceiveWindowHandleIntPtr As IntPtr = IntPtr.Zero        'Connection handle
@@ -2608,7 +2608,7 @@ Imports System.Reflection
             Try
 
                 'Check for reconnect needed on previous pass
-                If ReceiveBooleanM Then
+                If ReconnectBooleanM Then
 
                     'Yes - resend
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 901, "Reconnecting")
@@ -2620,7 +2620,7 @@ Imports System.Reflection
                     ServerConnect()
 
                     'No reconnect this time
-                    ReceiveBooleanM = False
+                    ReconnectBooleanM = False
 
                     'Ensure 1 send
                     ResendOnReconnectBoolean = True
@@ -2693,7 +2693,7 @@ Imports System.Reflection
 
                 'Check for broken connection - retried once, as a network failure
                 If ReceiveRetryBooleanM Then Throw
-                ReceiveBooleanM = True
+                ReconnectBooleanM = True
                 ReceiveRetryBooleanM = True
 
             Catch MCNFE As MedicsCommunicationNetworkFailureException
@@ -2709,7 +2709,7 @@ Imports System.Reflection
                 Else
 
                     'First retry - set next flag
-                    ReceiveBooleanM = True
+                    ReconnectBooleanM = True
 
                     'Was a retry
                     ReceiveRetryBooleanM = True
@@ -2729,7 +2729,7 @@ Imports System.Reflection
                     Case SocketError.ConnectionAborted
 
                         'Reconnect before resent
-                        ReceiveBooleanM = True
+                        ReconnectBooleanM = True
 
                     Case Else
 
