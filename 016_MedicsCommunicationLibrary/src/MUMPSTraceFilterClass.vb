@@ -30,9 +30,9 @@ Public Class MUMPSTraceFilterClass
           As Boolean
         ' Both sides are trimmed and upper-cased, so " medicscommunicationlibrary " also counts as
         ' this library.
-        Dim ThisCompañia As String = "MedicsCommunicationLibrary".Trim.ToUpper
+        Dim ThisLibraryName As String = "MedicsCommunicationLibrary".Trim.ToUpper
 
-        Dim ThisSource_B As Boolean
+        Dim OtherSource_B As Boolean
         Dim ThisXMLTrace_B As Boolean
         Dim ThisTraceMessageClass As TraceMessageClass
 
@@ -40,7 +40,7 @@ Public Class MUMPSTraceFilterClass
         ' If the source is this library, do not trace
         '
 
-        ThisSource_B = Not (source.Trim.ToUpper = ThisCompañia)
+        OtherSource_B = Not (source.Trim.ToUpper = ThisLibraryName)
 
         '---------------------------------------------------------------------
         ' If the message is not XML, do not trace
@@ -58,7 +58,7 @@ Public Class MUMPSTraceFilterClass
         End If
 
 
-        Return ServerValidBooleanM And ThisSource_B And ThisXMLTrace_B
+        Return ServerValidBooleanM And OtherSource_B And ThisXMLTrace_B
 
     End Function
 
