@@ -164,9 +164,9 @@ Module Utils
     End Sub
 
 
-    Sub OpenModule(ByVal Itm1 As String, ByVal Itm2 As String)
-        'Itm1 is like "101-111111"
-        'Itm2 contains "class"bt"
+    Sub OpenModule(ByVal ClickedHtml As String, ByVal ParentHtml As String)
+        'ClickedHtml is like "101-111111"
+        'ParentHtml contains "class"bt"
         Static ExecutionBlocked As Boolean = False
         If ExecutionBlocked Then
             If DBG Then MsgBox("busy")
@@ -191,34 +191,34 @@ Module Utils
             End If
 
             Dim strAccInfo As String = "", AccData As String = "", ModuleOpen As String = "", strTranData As String = ""
-            Dim execLine As String, ItmLow As String
+            Dim execLine As String, ClickedHtmlLow As String
 
             '2/11/2010
             '**Process "TAG's"' ONE at a time!*****
-            ItmLow = Itm1
+            ClickedHtmlLow = ClickedHtml
             ' Spaces are removed and the text is lowercased, so "class = 'BT'" matches
             ' "class='bt'". The checks run in order: bt opens one transaction with no account, ba
-            ' opens an account with all transactions, bd opens demographics, and sid in Itm2 opens
+            ' opens an account with all transactions, bd opens demographics, and sid in ParentHtml opens
             ' the schedule. Anything else logs in with no module.
-            ItmLow = ItmLow.Replace(" ", "")
-            ItmLow = ItmLow.ToLower
+            ClickedHtmlLow = ClickedHtmlLow.Replace(" ", "")
+            ClickedHtmlLow = ClickedHtmlLow.ToLower
             'class bt/class ba
-            If InStr(ItmLow, "class=bt", vbTextCompare) > 0 Or InStr(ItmLow, "class=""bt""", vbTextCompare) > 0 Or _
-                InStr(ItmLow, "class='bt'", vbTextCompare) > 0 Then
+            If InStr(ClickedHtmlLow, "class=bt", vbTextCompare) > 0 Or InStr(ClickedHtmlLow, "class=""bt""", vbTextCompare) > 0 Or _
+                InStr(ClickedHtmlLow, "class='bt'", vbTextCompare) > 0 Then
                 ModuleOpen = "<AI_OPEN>Y</AI_OPEN>"
-                strTranData = GetAcctOrTran(Itm2, True)
-            ElseIf InStr(ItmLow, "class=ba", vbTextCompare) > 0 Or InStr(ItmLow, "class=""ba""", vbTextCompare) > 0 Or _
-                InStr(ItmLow, "class='ba'", vbTextCompare) > 0 Then
+                strTranData = GetAcctOrTran(ParentHtml, True)
+            ElseIf InStr(ClickedHtmlLow, "class=ba", vbTextCompare) > 0 Or InStr(ClickedHtmlLow, "class=""ba""", vbTextCompare) > 0 Or _
+                InStr(ClickedHtmlLow, "class='ba'", vbTextCompare) > 0 Then
                 ModuleOpen = "<AI_OPEN>Y</AI_OPEN>"
-                AccData = GetAcctOrTran(Itm2, False)
+                AccData = GetAcctOrTran(ParentHtml, False)
                 strTranData = "<TRAN>ALL</TRAN>"
-            ElseIf InStr(ItmLow, "class=bd", vbTextCompare) > 0 Or InStr(ItmLow, "class=""bd""", vbTextCompare) > 0 Or _
-                InStr(ItmLow, "class='bd'", vbTextCompare) > 0 Then
+            ElseIf InStr(ClickedHtmlLow, "class=bd", vbTextCompare) > 0 Or InStr(ClickedHtmlLow, "class=""bd""", vbTextCompare) > 0 Or _
+                InStr(ClickedHtmlLow, "class='bd'", vbTextCompare) > 0 Then
                 ModuleOpen = "<DEMO_OPEN>Y</DEMO_OPEN>"
-                AccData = GetAcctOrTran(Itm2, False)
-            ElseIf InStr(Itm2, "sid='", vbTextCompare) > 0 Then
+                AccData = GetAcctOrTran(ParentHtml, False)
+            ElseIf InStr(ParentHtml, "sid='", vbTextCompare) > 0 Then
                 ModuleOpen = "<SCH_OPEN>Y</SCH_OPEN>"
-                AccData = "<SCH_DATA>" & EscapeArgValue(GetApptDetail(Itm2, "sid='", "'")) & "</SCH_DATA>"
+                AccData = "<SCH_DATA>" & EscapeArgValue(GetApptDetail(ParentHtml, "sid='", "'")) & "</SCH_DATA>"
             Else
                 ' With no module flag, the login string holds only the credentials and the
                 ' optional connection block.
