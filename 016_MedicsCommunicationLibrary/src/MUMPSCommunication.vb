@@ -1206,7 +1206,7 @@ Imports System.Reflection
                     TraceSourceF.TraceEvent(TraceEventType.Verbose, 305, "Loop - Row Length " & ReceiveCountInteger.ToString)
 
                     'Check for at least 5 characters
-                    If ReceiveCountInteger >= 5 Then
+                    If ReceiveCountInteger >= CommonCodeClass.DATABASE_ROW_STATUS_LENGTH Then
 
                         'Receive response
                         StreamReceive(ServerStreamM, ReceiveCountInteger)
@@ -1317,10 +1317,10 @@ Imports System.Reflection
         Loop 'Retry connection closed
 
         'Check for no error
-        If ReceiveString.StartsWith("|OK||") Then
+        If ReceiveString.StartsWith(CommonCodeClass.DATABASE_ROW_STATUS_OK) Then
 
             'Check for error
-            If ReceiveString.Substring(5).StartsWith(ERROR_TRIGGER_TEXT) Then
+            If ReceiveString.Substring(CommonCodeClass.DATABASE_ROW_STATUS_LENGTH).StartsWith(ERROR_TRIGGER_TEXT) Then
 
                 'Throw new exception of server error
                 Dim ErrorString As String = ReceiveString.Substring(ERROR_TEXT_START)        'Error portion
@@ -1330,7 +1330,7 @@ Imports System.Reflection
             End If 'Check for error
 
             'Return response after beginning status
-            Return ReceiveString.Substring(5)
+            Return ReceiveString.Substring(CommonCodeClass.DATABASE_ROW_STATUS_LENGTH)
 
 
         End If 'Check for beginning status
@@ -1423,7 +1423,7 @@ Imports System.Reflection
                     ReceiveCountInteger = StreamReceiveRowLengthNormal(ServerStreamM)
 
                     'Check for at least 5 characters
-                    If ReceiveCountInteger >= 5 Then
+                    If ReceiveCountInteger >= CommonCodeClass.DATABASE_ROW_STATUS_LENGTH Then
 
                         'Receive response
                         StreamReceive(ServerStreamM, ReceiveCountInteger)
@@ -1557,10 +1557,10 @@ Imports System.Reflection
             End If 'Check for error
 
             'Return response after beginning status
-            Dim StartInteger As Integer = ReceiveBufferByteA.Length - 5
+            Dim StartInteger As Integer = ReceiveBufferByteA.Length - CommonCodeClass.DATABASE_ROW_STATUS_LENGTH
             Dim ResponseBufferByteA(StartInteger - 1) As Byte
 
-            Array.ConstrainedCopy(ReceiveBufferByteA, 5, ResponseBufferByteA, 0, StartInteger)
+            Array.ConstrainedCopy(ReceiveBufferByteA, CommonCodeClass.DATABASE_ROW_STATUS_LENGTH, ResponseBufferByteA, 0, StartInteger)
 
             'Return response
             Return ResponseBufferByteA
@@ -1720,7 +1720,7 @@ Imports System.Reflection
                         ReceiveCountInteger = StreamReceiveRowLengthNormal(ServerStreamM)
 
                         'Check for at least 5 characters
-                        If ReceiveCountInteger >= 5 Then
+                        If ReceiveCountInteger >= CommonCodeClass.DATABASE_ROW_STATUS_LENGTH Then
 
                             'Receive response
                             StreamReceive(ServerStreamM, ReceiveCountInteger)
@@ -1832,10 +1832,10 @@ Imports System.Reflection
             Loop 'Send with retry
 
             'Check for no error
-            If ReceiveString.StartsWith("|OK||") Then
+            If ReceiveString.StartsWith(CommonCodeClass.DATABASE_ROW_STATUS_OK) Then
 
                 'Check for error
-                If ReceiveString.Substring(5).StartsWith(ERROR_TRIGGER_TEXT) Then
+                If ReceiveString.Substring(CommonCodeClass.DATABASE_ROW_STATUS_LENGTH).StartsWith(ERROR_TRIGGER_TEXT) Then
 
                     'Throw new exception of server error
                     Dim ErrorString As String = ReceiveString.Substring(ERROR_TEXT_START)        'Error portion
@@ -1897,7 +1897,7 @@ Imports System.Reflection
                         ReceiveCountInteger = StreamReceiveRowLengthNormal(ServerStreamM)
 
                         'Check for at least 5 characters
-                        If ReceiveCountInteger >= 5 Then
+                        If ReceiveCountInteger >= CommonCodeClass.DATABASE_ROW_STATUS_LENGTH Then
 
                             'Receive response
                             StreamReceive(ServerStreamM, ReceiveCountInteger)
@@ -2008,11 +2008,11 @@ Imports System.Reflection
             Loop 'Send with retry
 
             'Check for no error on end record
-            If Not ReceiveString.StartsWith("|OK||") Then
+            If Not ReceiveString.StartsWith(CommonCodeClass.DATABASE_ROW_STATUS_OK) Then
 
                 Throw New MedicsCommunicationMissingBeginningException("Missing beginning status")
 
-            ElseIf ReceiveString.Substring(5).StartsWith(ERROR_TRIGGER_TEXT) Then
+            ElseIf ReceiveString.Substring(CommonCodeClass.DATABASE_ROW_STATUS_LENGTH).StartsWith(ERROR_TRIGGER_TEXT) Then
 
                 Throw New MedicsCommunicationServerException(ReceiveString.Substring(ERROR_TEXT_START))
 
@@ -2021,7 +2021,7 @@ Imports System.Reflection
         End If 'Check for END option
 
         'Return response without beginning status
-        Return ReceiveString.Substring(5)
+        Return ReceiveString.Substring(CommonCodeClass.DATABASE_ROW_STATUS_LENGTH)
 
     End Function 'SetDataBytes
 
@@ -2986,7 +2986,7 @@ Imports System.Reflection
                 RaiseEvent ReceiveListener(Me, New MedicsCommunicationReceiveListenerEventArgs(ReceiveString, ListenerAcceptStreamM))
 
                 'Check for ending
-                If ReceiveString.StartsWith("|END|") Then
+                If ReceiveString.StartsWith(CommonCodeClass.DATABASE_ROW_STATUS_END) Then
 
                     ListenerReadBooleanM = False
 
@@ -3003,7 +3003,7 @@ Imports System.Reflection
         Try
 
             'Send end
-            StreamSend(ListenerAcceptStreamM, "|END|")
+            StreamSend(ListenerAcceptStreamM, CommonCodeClass.DATABASE_ROW_STATUS_END)
 
         Catch E1 As Exception
 
