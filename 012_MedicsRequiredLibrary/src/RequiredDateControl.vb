@@ -10,7 +10,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
     Sub New()
         MyBase.New()
         TracingStart()
-        MyBase.Mask = "00/00/0000"
+        MyBase.Mask = MASK_DATE
     End Sub
 
     ''' <summary>
@@ -31,17 +31,17 @@ Imports MedicsCommonLibrary.CommonCodeClass
             ' An invalid or empty entry reads as 01/01/1850, the same lower bound the setter
             ' clamps to.
             If DateValid Then Return Date.ParseExact(Text, FORMAT_DATE, Nothing)
-            Return #01/01/1850#
+            Return DATE_MINIMUM
         End Get
         Set(ByVal NewDate_IN As Date)
             ' Out-of-range dates are clamped, not rejected. A future date becomes today unless
             ' allowed; anything before 1850 becomes 01/01/1850.
             If AllowFutureDate = False AndAlso NewDate_IN.Date > Date.Today Then
-                Text = Format(Date.Today, "MM/dd/yyyy")
-            ElseIf NewDate_IN.Date < #01/01/1850# Then
-                Text = Format(#01/01/1850#, "MM/dd/yyyy")
+                Text = Format(Date.Today, FORMAT_DATE)
+            ElseIf NewDate_IN.Date < DATE_MINIMUM Then
+                Text = Format(DATE_MINIMUM, FORMAT_DATE)
             Else
-                Text = Format(NewDate_IN, "MM/dd/yyyy")
+                Text = Format(NewDate_IN, FORMAT_DATE)
             End If
         End Set
     End Property
@@ -58,7 +58,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
             Case Keys.Delete, Keys.Back
                 ' Deleting everything in shortcut mode returns the box to the date mask.
                 If Me.Mask = "" AndAlso Text = "" Then
-                    MyBase.Mask = "00/00/0000"
+                    MyBase.Mask = MASK_DATE
                 End If
         End Select
         MyBase.OnKeyUp(e)
@@ -82,7 +82,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
                     Exit Sub
                 End Try
                 ' Restore the mask before DateValue writes the formatted date into Text.
-                MyBase.Mask = "00/00/0000"
+                MyBase.Mask = MASK_DATE
                 ' With future dates disallowed, any positive offset becomes today rather than
                 ' failing.
                 If AllowFutureDate = False AndAlso Days > 0 Then
@@ -99,10 +99,10 @@ Imports MedicsCommonLibrary.CommonCodeClass
                     e.Cancel = True
                     Exit Sub
                 End Try
-                MyBase.Mask = "00/00/0000"
+                MyBase.Mask = MASK_DATE
                 CalculatedDate = DateAdd(DateInterval.Day, Days, Date.Today)
             ElseIf T1 = "T" Then
-                MyBase.Mask = "00/00/0000"
+                MyBase.Mask = MASK_DATE
             Else
                 ' Anything not starting with T+ or T- and not exactly T cancels validation and
                 ' keeps focus.
@@ -113,14 +113,14 @@ Imports MedicsCommonLibrary.CommonCodeClass
             DateValue = CalculatedDate
         End If
         ' An unfilled mask counts as no entry and skips the date checks.
-        If Text <> "  /  /" Then
+        If Text <> MASK_DATE_BLANK Then
             If Not DateValid Then
                 MessageBox.Show("Enter a valid date" & ControlMessageName)
                 e.Cancel = True
             ElseIf AllowFutureDate = False AndAlso DateValue > Date.Today Then
                 MessageBox.Show("Cannot have a future date" & ControlMessageName)
                 e.Cancel = True
-            ElseIf DateValue < #01/01/1850# Then
+            ElseIf DateValue < DATE_MINIMUM Then
                 MessageBox.Show("Cannot have a date 1850" & ControlMessageName)
                 e.Cancel = True
             End If
