@@ -70,12 +70,12 @@ Imports MedicsCommonLibrary.CommonCodeClass
         ' Resolve the shortcut into a date before the normal checks below. For example, "T-5"
         ' gives five days before today, and "T" gives today.
         If Me.Mask = "" Then
-            Dim T1 As String = Text.Trim.ToUpper
+            Dim ShortcutString As String = Text.Trim.ToUpper
             Dim CalculatedDate As Date = Date.Today
-            If T1.StartsWith("T+") Then
+            If ShortcutString.StartsWith("T+") Then
                 Dim Days As Integer = 0
                 Try
-                    Days = IntegerPositive(StringToInteger(T1.Substring(2)))
+                    Days = IntegerPositive(StringToInteger(ShortcutString.Substring(2)))
                 Catch ex As ArgumentOutOfRangeException
                     MessageBox.Show("Invalid date calculation" & ControlMessageName())
                     e.Cancel = True
@@ -90,10 +90,10 @@ Imports MedicsCommonLibrary.CommonCodeClass
                 Else
                     CalculatedDate = DateAdd(DateInterval.Day, Days, Date.Today)
                 End If
-            ElseIf T1.StartsWith("T-") Then
+            ElseIf ShortcutString.StartsWith("T-") Then
                 Dim Days As Integer = 0
                 Try
-                    Days = -IntegerPositive(StringToInteger(T1.Substring(2)))
+                    Days = -IntegerPositive(StringToInteger(ShortcutString.Substring(2)))
                 Catch ex As ArgumentOutOfRangeException
                     MessageBox.Show("Invalid date calculation" & ControlMessageName())
                     e.Cancel = True
@@ -101,7 +101,7 @@ Imports MedicsCommonLibrary.CommonCodeClass
                 End Try
                 MyBase.Mask = MASK_DATE
                 CalculatedDate = DateAdd(DateInterval.Day, Days, Date.Today)
-            ElseIf T1 = "T" Then
+            ElseIf ShortcutString = "T" Then
                 MyBase.Mask = MASK_DATE
             Else
                 ' Anything not starting with T+ or T- and not exactly T cancels validation and
