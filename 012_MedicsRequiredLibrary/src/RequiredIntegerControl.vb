@@ -73,7 +73,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
 
     TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
 
-    If e.KeyChar >= ChrW(&H30) AndAlso e.KeyChar <= ChrW(&H39) Then
+    If e.KeyChar >= "0"c AndAlso e.KeyChar <= "9"c Then
     ElseIf e.KeyChar = ChrW(Keys.Back) Then
     ElseIf e.KeyChar = "."c Then 'decimals not permitted
       e.Handled = True
