@@ -275,7 +275,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
 
     ' The default index and a type of 0 are what the caller gets back when nothing matches.
     MatchIndex_OUT = DefaultIndexInteger_IN
-    MatchType_OUT = 0
+    MatchType_OUT = MatchTypeEnum.None
 
     For I = 0 To Items.Count - 1
 
@@ -317,7 +317,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
     TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
 
     MatchIndex_OUT = DefaultIndexInteger_IN
-    MatchType_OUT = 0
+    MatchType_OUT = MatchTypeEnum.None
 
     For I = 0 To Items.Count - 1
 
@@ -373,7 +373,7 @@ Imports MedicsCommonLibrary.CommonProceduresCode
     TraceSourceG.TraceEvent(TraceEventType.Information, 0, "Starting")
 
     MatchIndex_OUT = DefaultIndexInteger_IN
-    MatchType_OUT = 0
+    MatchType_OUT = MatchTypeEnum.None
 
     For I = 0 To Items.Count - 1
 
