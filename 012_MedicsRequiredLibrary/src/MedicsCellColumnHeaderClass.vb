@@ -5,7 +5,7 @@ Public Class MedicsCellColumnHeaderClass
 
     'Fill weight is used to calculate column width
     'If property is not set  system will use the number 10
-    Private FillWeightIntegerPM As Integer = 10 'set sets default at ten
+    Private FillWeightIntegerPM As Integer = FILL_WEIGHT_DEFAULT 'set sets default at ten
     Private DataTypeEnumPM As MedicsDataTypeEnum = MedicsDataTypeEnum.SystemString
 
     Public Overrides ReadOnly Property CellType() As MedicsCellTypeEnum
