@@ -1476,12 +1476,12 @@ Partial Public Class RequiredGridControl
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanInteger_IN.ToString
 
-            Case 10 To 25 + 10
+            Case SPAN_EXTENSION_1 To 25 + SPAN_EXTENSION_1
                 SpanString = Chr((SpanInteger_IN - SPAN_EXTENSION_1) + SPAN_ASCII_1)
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanString
 
-            Case 10 + 26 To 25 + 10 + 26
+            Case SPAN_EXTENSION_2 To 25 + SPAN_EXTENSION_2
                 SpanString = Chr(SpanInteger_IN - SPAN_EXTENSION_2 + SPAN_ASCII_2)
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanString
