@@ -2269,12 +2269,12 @@ Partial Public Class RequiredGridControl
 
         ' The cell is the one recorded by MouseDown and RowColChange, not one computed from the
         ' click position.
-        Dim CellZero As FlexCell.Cell = Me.Cell(CurrentRow, CurrentCol)
+        Dim CurrentGridCell As FlexCell.Cell = Me.Cell(CurrentRow, CurrentCol)
 
-        Select Case CellZero.CellType
+        Select Case CurrentGridCell.CellType
             Case CellTypeEnum.Button
-                Dim LeftInteger As Integer = CellZero.Bounds.X
-                Dim WidthInteger As Integer = CellZero.Bounds.Width
+                Dim LeftInteger As Integer = CurrentGridCell.Bounds.X
+                Dim WidthInteger As Integer = CurrentGridCell.Bounds.Width
                 Dim RightInteger As Integer = LeftInteger + WidthInteger
                 Dim FarRightInteger As Integer = RightInteger - 17
 
@@ -2297,7 +2297,7 @@ Partial Public Class RequiredGridControl
                 End If
         End Select
 
-        CellZero = Nothing
+        CurrentGridCell = Nothing
 
         TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
     End Sub
