@@ -1476,12 +1476,12 @@ Partial Public Class RequiredGridControl
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanInteger_IN.ToString
 
-            Case 10 To 25 + 10
+            Case SPAN_EXTENSION_1 To 25 + SPAN_EXTENSION_1
                 SpanString = Chr((SpanInteger_IN - SPAN_EXTENSION_1) + SPAN_ASCII_1)
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanString
 
-            Case 10 + 26 To 25 + 10 + 26
+            Case SPAN_EXTENSION_2 To 25 + SPAN_EXTENSION_2
                 SpanString = Chr(SpanInteger_IN - SPAN_EXTENSION_2 + SPAN_ASCII_2)
                 TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished - " & SpanString)
                 Return SpanString
@@ -2269,12 +2269,12 @@ Partial Public Class RequiredGridControl
 
         ' The cell is the one recorded by MouseDown and RowColChange, not one computed from the
         ' click position.
-        Dim CellZero As FlexCell.Cell = Me.Cell(CurrentRow, CurrentCol)
+        Dim CurrentGridCell As FlexCell.Cell = Me.Cell(CurrentRow, CurrentCol)
 
-        Select Case CellZero.CellType
+        Select Case CurrentGridCell.CellType
             Case CellTypeEnum.Button
-                Dim LeftInteger As Integer = CellZero.Bounds.X
-                Dim WidthInteger As Integer = CellZero.Bounds.Width
+                Dim LeftInteger As Integer = CurrentGridCell.Bounds.X
+                Dim WidthInteger As Integer = CurrentGridCell.Bounds.Width
                 Dim RightInteger As Integer = LeftInteger + WidthInteger
                 Dim FarRightInteger As Integer = RightInteger - 17
 
@@ -2297,7 +2297,7 @@ Partial Public Class RequiredGridControl
                 End If
         End Select
 
-        CellZero = Nothing
+        CurrentGridCell = Nothing
 
         TraceSourceG.TraceEvent(TraceEventType.Verbose, 0, "Finished")
     End Sub
