@@ -78,12 +78,12 @@ namespace CreditCardPostingUI
         /// Get or set the entity collection
         /// </summary>
 
-        List<string> myVar = new List<string>();
+        List<string> _entities = new List<string>();
         public List<string> Entities
         {
-            get { return myVar; }
+            get { return _entities; }
             // Items are strings; an entity is matched by the string form of its number.
-            set { myVar = value; RefreshData(); }
+            set { _entities = value; RefreshData(); }
         }
 
         #endregion
