@@ -182,7 +182,7 @@ namespace CreditCardPostingUI
             if (_bDataRefreshing) return;
             errorProvider1.SetError(cmbEntity, string.Empty);
 
-            int temp = 1;
+            int newSelect = 1;
             if (_data != null)
             {
                 // Clear all scope fields first so only the chosen one is left set.
@@ -193,25 +193,25 @@ namespace CreditCardPostingUI
                 {
                     // Convert.ToInt32(null) is 0, so Entity stays 0 until an item is picked.
                     _data.Entity = Convert.ToInt32(cmbEntity.SelectedItem);
-                    temp = 4;
+                    newSelect = 4;
                 }
                 else if (rdbSystem.Checked)
                 {
                     _data.SystemId = Environment.MachineName;
-                    temp = 3;
+                    newSelect = 3;
                 }
                 else if (rdbUser.Checked)
                 {
                     _data.UserName = _dataUserName;
                     if (string.IsNullOrEmpty(_data.UserName))
                         _data.UserName = CurrentUser;
-                    temp = 2;
+                    newSelect = 2;
                 }
 
             }
 
             cmbEntity.Enabled = rdbEntity.Checked;
-            btnSelect.Enabled = (temp != _origSelect);
+            btnSelect.Enabled = (newSelect != _origSelect);
             // With a record, its own change tracking decides the Save button.
             if (_data != null)
                 btnSelect.Enabled = _data.IsModified();
@@ -249,28 +249,28 @@ namespace CreditCardPostingUI
             // Without a record, the error goes to the caller instead of being shown on screen.
             if (_data == null) { throw new ArgumentNullException("DataSource"); }
 
-            int temp = 1;
+            int newSelect = 1;
 
             // Scope fields are set again here so the stored record holds exactly one scope.
             // "Remember me" always saves CurrentUser.
             if (rdbEntity.Checked)
             {
                 _data.Entity = Convert.ToInt32(cmbEntity.SelectedItem);
-                temp = 4;
+                newSelect = 4;
 
                 _data.UserName = _data.SystemId = string.Empty;
             }
             else if (rdbSystem.Checked)
             {
                 _data.SystemId = Environment.MachineName;
-                temp = 3;
+                newSelect = 3;
                 _data.Entity = 0;
                 _data.UserName = string.Empty;
             }
             else if (rdbUser.Checked)
             {
                 _data.UserName = CurrentUser;
-                temp = 2;
+                newSelect = 2;
                 _data.SystemId = string.Empty;
                 _data.Entity = 0;
 
@@ -294,7 +294,7 @@ namespace CreditCardPostingUI
                     // "Do not remember" deletes a saved record after confirmation. For a new
                     // record, or when the user answers No, nothing is stored and SaveButtonClick
                     // is raised.
-                    if (temp == 1)
+                    if (newSelect == 1)
                     {
                         if (_data.IsNew() == false)
                         {
@@ -322,7 +322,7 @@ namespace CreditCardPostingUI
                     return;
                 }
 
-                _origSelect = temp;
+                _origSelect = newSelect;
                 if (msg.Length > 0)
                     MessageBox.Show(msg, FindForm().Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
 
