@@ -283,7 +283,7 @@ namespace CreditCardPostingUI
 
 
             string msg = string.Empty;
-            bool escapeFlag = false;
+            bool deleted = false;
             // With no Database, nothing is stored and no message is shown, but SaveButtonClick is
             // still raised.
             if (_data.Database != null)
@@ -305,7 +305,7 @@ namespace CreditCardPostingUI
                             {
                                 msg = "Your selection is deleted successfully";
                                 _data.DeleteRecord(_data.Database);
-                                escapeFlag = true;
+                                deleted = true;
                             }
 
                         }
@@ -330,7 +330,7 @@ namespace CreditCardPostingUI
 
             // Exactly one of the two events is raised per click that gets past validation and
             // storage errors.
-            if (escapeFlag)
+            if (deleted)
             {
                 if (RecordDeleted != null)
                     RecordDeleted(this, new EventArgs());
